@@ -9,7 +9,6 @@ using System.Web.UI.HtmlControls;
 using DotNetNuke;
 using DotNetNuke.Entities.Modules.Actions;
 using DotNetNuke.Security;
-using DotNetNuke.UI.Skins;
 using Microsoft.VisualBasic;
 
 

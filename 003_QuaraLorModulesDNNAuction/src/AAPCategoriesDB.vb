@@ -24,7 +24,7 @@ Public Class AAPCategoriesDB
         Dim Reader As SqlDataReader
         sSQL = "select CategoryParent from AAPcategories where CategoryID=" & CLng(CategoryID)
         dB = New ConnectDB
-        Con = dB.GetCon
+        Con = dB.ConnectDB
         Con.Open()
         Cmd = New SqlCommand(sSQL, Con)
         Reader = Cmd.ExecuteReader()
@@ -41,7 +41,7 @@ Public Class AAPCategoriesDB
         Dim Reader As SqlDataReader
         Dim sSQL As String = "select * from AAPcategories where categoryparent=" & CLng(CategoryID)
         Dim dB As New ConnectDB
-        Con = dB.GetCon
+        Con = dB.ConnectDB
         Con.Open()
         Cmd = New SqlCommand(sSQL, Con)
         Reader = Cmd.ExecuteReader()
@@ -68,7 +68,7 @@ Public Class AAPCategoriesDB
         dB.SQLExecute(sSQL)
 
         dB = New ConnectDB
-        Con = dB.GetCon
+        Con = dB.ConnectDB
         Con.Open()
         sSQL = "select * from AAPItems where approved<>0"
         Cmd = New SqlCommand(sSQL, Con)
@@ -81,7 +81,7 @@ Public Class AAPCategoriesDB
 
     Public Function CategoryName(ByVal CategoryID As String) As String
         Dim dB As New ConnectDB
-        Dim Con As SqlConnection = dB.GetCon
+        Dim Con As SqlConnection = dB.ConnectDB
         Dim sSQL As String = "select CategoryName from AAPCategories where CategoryID=" & CLng(CategoryID)
         Con.Open()
         Dim Cmd As SqlCommand = New SqlCommand(sSQL, Con)
@@ -135,7 +135,7 @@ Public Class AAPCategoriesDB
     End Function
     Public Function GetCategoryChildren(ByVal CategoryID As String, ByVal DefaultASP As String, ByVal Admin As String, Optional ByVal Deli As String = "<br>", Optional ByVal MaxSubCat As Integer = 0) As String
         Dim dB As New ConnectDB
-        Dim Con As SqlConnection = dB.GetCon
+        Dim Con As SqlConnection = dB.ConnectDB
         If CategoryID = "" Then CategoryID = "0"
         Dim sSQL As String = "select * from AAPcategories where categoryParent=" & CLng(CategoryID) & " order by categoryname"
         dB = New ConnectDB
@@ -168,7 +168,7 @@ Public Class AAPCategoriesDB
     Function GetCategoryDetails(ByVal CategoryID As String) As CategoryDetails
         If CategoryID = "" Then CategoryID = "0"
         Dim dB As New ConnectDB
-        Dim Con As SqlConnection = dB.GetCon
+        Dim Con As SqlConnection = dB.ConnectDB
         Dim sSQL As String = "select * from AAPCategories where CategoryID=" & CLng(CategoryID)
         dB = New ConnectDB
         Dim Ds As DataSet = dB.SQLdataset(sSQL)

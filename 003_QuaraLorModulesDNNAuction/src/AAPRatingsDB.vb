@@ -32,7 +32,7 @@ Public Class AAPRatingsDB
     End Function
     Public Function GetReviewDetails(ByVal ReviewID As String) As ReviewDetails
         Dim dB As New ConnectDB
-        Dim Con As SqlClient.SqlConnection = dB.GetCon
+        Dim Con As SqlClient.SqlConnection = dB.ConnectDB
         Dim sSQL As String = "select * from Reviews where ReviewID=" & CLng(ReviewID)
         dB = New ConnectDB
         Dim Reader As SqlClient.SqlDataReader = dB.SQLDataReader1(sSQL)

@@ -7,7 +7,7 @@ Imports QuaraLor.Modules.DNNAuction.zForums
 Imports System.Web.UI.Page
 Imports MessagingInterfaceMI
 Public Class AllBuying
-    Private UserID As String = (New GetUserID).c()
+    Private UserID As String = (New GetUserID).GetUserID()
     Dim context As HttpContext = HttpContext.Current
 
 

@@ -7,7 +7,7 @@ Imports System.Web.UI.Page
 Imports MessagingInterfaceMI
 Imports System.Web
 Public Class AllSelling
-    Dim UserID As String = (New GetUserID).c()
+    Dim UserID As String = (New GetUserID).GetUserID()
     Dim context As HttpContext = HttpContext.Current
 
     Function GetSelling(ByVal SortBy As String) As DataSet

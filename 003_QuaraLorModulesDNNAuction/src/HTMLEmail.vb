@@ -68,7 +68,7 @@ Public Class HTMLEmail
 
     Sub send()
         Dim oSM As New SendMail
-        oSM.e(Email, Subject, HTML, True, BCC)
+        oSM.SendMail(Email, Subject, HTML, True, BCC)
     End Sub
 
 End Class

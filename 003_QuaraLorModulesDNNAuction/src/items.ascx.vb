@@ -60,7 +60,7 @@ End Function
 Public Function GetItemDetails(ByVal ItemID As String) As ItemDetails
 
 Dim connect As New ConnectDB
-Dim cnt As SqlClient.SqlConnection = connect.DatabaseConnection
+Dim cnt As SqlClient.SqlConnection = connect.ConnectDB
 
 If ItemID = "" Then ItemID = "0"
 
@@ -424,7 +424,7 @@ End Function
 Public Function AddItem(ByVal CategoryID As String, ByVal ItemName As String, ByVal ItemDescription As String, ByVal Approved As Boolean, ByVal Quantity As String, ByVal Days As String, ByVal StartPrice As Double, ByVal ReservePrice As Double, ByVal IncrementBid As Integer, ByVal BuyItNow As String, ByVal Location As String, ByVal Payment As String, ByVal Delivery As String, ByVal DeliveryFee As String, ByVal Featured As Boolean, ByVal Bold As Boolean, ByVal Highlight As Boolean, ByVal Gallery As Boolean, ByVal File1 As HtmlControls.HtmlInputFile, ByVal File2 As HtmlControls.HtmlInputFile, ByVal File3 As HtmlControls.HtmlInputFile, ByVal File4 As HtmlControls.HtmlInputFile, ByVal File5 As HtmlControls.HtmlInputFile, Optional ByVal ClosingDate As String = "") As String
 
 Dim txt As String = ""
-Dim userid As String = New GetUserID().UserID
+Dim userid As String = New GetUserID().GetUserID()
 Dim startbid, endbid As Date
 
 startbid = Now
@@ -459,7 +459,7 @@ End Function
 Public Function AddItem2(ByVal CategoryID As String, ByVal ItemName As String, ByVal ItemDescription As String, ByVal Approved As Boolean, ByVal Quantity As String, ByVal Days As String, ByVal StartPrice As Double, ByVal ReservePrice As Double, ByVal IncrementBid As Double, ByVal BuyItNow As String, ByVal Location As String, ByVal Payment As String, ByVal Delivery As String, ByVal DeliveryFee As String, ByVal Featured As Boolean, ByVal Bold As Boolean, ByVal Highlight As Boolean, ByVal Gallery As Boolean, ByVal ItemURL As String) As String
 
     Dim txt As String = ""
-    Dim userid As String = New GetUserID().UserID
+    Dim userid As String = New GetUserID().GetUserID()
     Dim startbid, endbid As Date
 
     startbid = Now
@@ -496,7 +496,7 @@ End Function
 
 Public Function SaveItem(ByVal ItemID As String, ByVal CategoryID As String, ByVal ItemName As String, ByVal ItemDescription As String, ByVal Approved As Boolean, ByVal Quantity As String, ByVal StartPrice As Double, ByVal ReservePrice As Double, ByVal IncrementBid As Double, ByVal BuyItNow As String, ByVal Location As String, ByVal Payment As String, ByVal Delivery As String, ByVal DeliveryFee As String, ByVal Featured As Boolean, ByVal Bold As Boolean, ByVal Highlight As Boolean, ByVal Gallery As Boolean, ByVal File1 As HtmlControls.HtmlInputFile, ByVal File2 As HtmlControls.HtmlInputFile, ByVal File3 As HtmlControls.HtmlInputFile, ByVal File4 As HtmlControls.HtmlInputFile, ByVal File5 As HtmlControls.HtmlInputFile) As String
 
-    Dim userid As String = New GetUserID().UserID
+    Dim userid As String = New GetUserID().GetUserID()
 
     Dim txt As String = "update AAPItems set ItemName='" & SQLTrim(ItemName) & "'," & _
     "CategoryID=" & CategoryID & "," & _
