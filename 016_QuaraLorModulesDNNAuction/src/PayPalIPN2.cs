@@ -119,7 +119,7 @@ namespace QuaraLor.Modules.DNNAuction
 				if (ValidTxn)
 				{
 					HttpWebRequest objRequestIPN;
-					string strRequest = "https://www.paypal.com/cgi-bin/webscr";
+					string strRequest = System.Configuration.ConfigurationManager.AppSettings["PayPalIPNUrl"] ?? "https://www.paypal.com/cgi-bin/webscr";
 					objRequestIPN = (HttpWebRequest)WebRequest.Create(strRequest);
 					objRequestIPN.Method = "POST";
 					objRequestIPN.ContentLength = strEmail.Length;
