@@ -46,7 +46,7 @@ Public Class AAPCategoriesDB
         Cmd = New SqlCommand(sSQL, Con)
         Reader = Cmd.ExecuteReader()
 
-        If Reader.Read Then DeleteCategory(Reader.Item("CategoryID"))
+        While Reader.Read : DeleteCategory(Reader.Item("CategoryID")) : End While
         Reader.Close()
         Con.Close()
 
@@ -63,7 +63,7 @@ Public Class AAPCategoriesDB
         Dim Reader As SqlDataReader
         Dim Cmd As SqlCommand
         Dim Con As SqlConnection
-        Dim sSQL As String = "update categories set Itemctr=0"
+        Dim sSQL As String = "update AAPcategories set Itemctr=0"
         Dim dB As New ConnectDB
         dB.SQLExecute(sSQL)
 

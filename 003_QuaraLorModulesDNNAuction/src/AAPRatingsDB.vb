@@ -26,7 +26,7 @@ Public Class AAPRatingsDB
     End Function
     Public Function ReviewsForApproval(Optional ByVal Sort As String = "Itemname") As DataSet
         If Sort Is Nothing OrElse Not Regex.IsMatch(Sort, "^[\w\.]+( (asc|desc))?$", RegexOptions.IgnoreCase) Then Sort = "Itemname"
-        Dim sSQL As String = "select AAPItems.Itemname,reviews.* from AAPreviews,AAPItems where AAPItems.Itemid=AAPreviews.Itemid and  Reviews.approved=0 order by " & Sort
+        Dim sSQL As String = "select AAPItems.Itemname,reviews.* from Reviews,AAPItems where AAPItems.Itemid=Reviews.Itemid and  Reviews.approved=0 order by " & Sort
         Dim dB As New ConnectDB
         ReviewsForApproval = dB.SQLdataset(sSQL)
     End Function

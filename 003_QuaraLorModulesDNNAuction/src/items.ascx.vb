@@ -326,7 +326,7 @@ Dim di As IO.DirectoryInfo
 
 If FileX.PostedFile.FileName.Length > 0 Then
 
-            Dim fname As String = HttpContext.Current.Request.MapPath("auctionpictures") & "\" & ID & "\"
+            Dim fname As String = HttpContext.Current.Request.MapPath("~/AuctionPictures/" & ID) & "/"
             di = New IO.DirectoryInfo(fname)
 
             If Not di.Exists Then di.Create()

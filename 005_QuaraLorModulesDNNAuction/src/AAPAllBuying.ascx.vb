@@ -22,8 +22,8 @@ Partial Public Class AAPAllBuying
 
     Dim ItemID As String = ""
     ''' <summary>
-    ''' Tab index 0-3 for watched, bidding, won and didn't win; set from the "p" request value only
-    ''' on the first load of the page.
+    ''' Tab index 0-3 for watched, bidding, won and didn't win; set from the "p" request value on
+    ''' every request.
     ''' </summary>
     Dim TabNo As Integer = 0
 
@@ -70,6 +70,11 @@ Partial Public Class AAPAllBuying
 
     Public Sub Page_Load(ByVal Src As Object, ByVal E As EventArgs) Handles MyBase.Load
         ' Entry point to the page
+        If Request.Params("p") <> "" Then
+            ' A non-numeric value makes CInt throw; values other than 1-3 fall through to the
+            ' watched panel.
+            TabNo = CInt(Request.Params("p"))
+        End If
         If Not Page.IsPostBack Then
 
             'Menu1, New menu Style 2006
@@ -88,11 +93,6 @@ Partial Public Class AAPAllBuying
                 objmenu.AddMenu(Menu, Localization.GetString("Watching", CommonLocalResourceFile), Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/0/Default.aspx"))
             End If
 
-            If Request.Params("p") <> "" Then
-                ' A non-numeric value makes CInt throw; values other than 1-3 fall through to the
-                ' watched panel.
-                TabNo = CInt(Request.Params("p"))
-            End If
             Select Case TabNo
                 Case 1
                     Panel1.Visible = True

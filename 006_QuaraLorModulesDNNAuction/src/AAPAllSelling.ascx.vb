@@ -17,8 +17,7 @@ Partial Public Class AAPAllSelling
 
     Dim itemId As Integer
     ''' <summary>
-    ''' Selects the list: 0 selling, 1 sold, 2 unsold. It is set from "p" only on the first request,
-    ''' so on postbacks it stays 0.
+    ''' Selects the list: 0 selling, 1 sold, 2 unsold. It is set from "p" on every request.
     ''' </summary>
     Dim TabNo As Integer = 0
 
@@ -75,13 +74,12 @@ Partial Public Class AAPAllSelling
             ' Signed-out users get no menu, but the grids below are still loaded.
             Menu.Visible = False
         End If
+        ' A missing "p" compares equal to "" in VB, so TabNo stays 0. A non-numeric value
+        ' makes CInt throw.
+        If Request.Params("p") <> "" Then
+            TabNo = CInt(Request.Params("p"))
+        End If
         If Not Page.IsPostBack Then
-
-            ' A missing "p" compares equal to "" in VB, so TabNo stays 0. A non-numeric value
-            ' makes CInt throw.
-            If Request.Params("p") <> "" Then
-                TabNo = CInt(Request.Params("p"))
-            End If
 
             ' Values other than 0, 1 or 2 leave every panel and the title as the markup sets them.
             Select Case TabNo

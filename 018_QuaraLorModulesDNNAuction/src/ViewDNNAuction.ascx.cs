@@ -308,14 +308,11 @@ namespace QuaraLor.Modules.DNNAuction
             if (Operators.CompareString(this.Request.Params["CategoryID"], "", false) != 0)
             {
                 CategoryID.Text = this.Request.Params["CategoryID"];
+                AuctionType.Text = this.Request.Params["AuctionType"];
                 Navigation.Visible = true;
             }
-            // On the first request this runs after the query-string check above, so CategoryID
-            // ends as "0" whatever the query held.
             if (!IsPostBack)
             {
-                CategoryID.Text = "0";
-
                 // A property cannot be passed by ref, so a local is used. Assigning it back goes
                 // through the setter, which unhooks and rehooks Menu2_MenuItemClick.
                 System.Web.UI.WebControls.Menu mainMenu = Menu;
