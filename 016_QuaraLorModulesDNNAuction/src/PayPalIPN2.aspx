@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="QuaraLor.Modules.DNNAuction.PayPalIPN2" %>
