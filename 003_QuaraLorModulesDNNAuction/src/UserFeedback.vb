@@ -14,22 +14,22 @@ Public Class UserFeedback
         Command.Connection.Open()
     End Function
 
-    Public Function GetUserFeedback(ByVal UserID As Integer) As SqlDataReader
-        Dim Cmd As SqlCommand = Command("select AAPUsers.*,Username from AAPUsers,{ObjectQualifier}Users where AAPUsers.UserID={ObjectQualifier}Users.UserID and AAPUsers.UserID=@UserID")
+    Private Function UserReader(ByVal SQL As String, ByVal UserID As Integer) As SqlDataReader
+        Dim Cmd As SqlCommand = Command(SQL)
         Cmd.Parameters.AddWithValue("@UserID", UserID)
-        GetUserFeedback = Cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        UserReader = Cmd.ExecuteReader(CommandBehavior.CloseConnection)
+    End Function
+
+    Public Function GetUserFeedback(ByVal UserID As Integer) As SqlDataReader
+        GetUserFeedback = UserReader("select AAPUsers.*,Username from AAPUsers,{ObjectQualifier}Users where AAPUsers.UserID={ObjectQualifier}Users.UserID and AAPUsers.UserID=@UserID", UserID)
     End Function
 
     Public Function GetUserFeedbacks(ByVal UserID As Integer) As SqlDataReader
-        Dim Cmd As SqlCommand = Command("select RatingID,AAPRatings.ItemID,Score,Comments,Posted,Username from AAPRatings,{ObjectQualifier}Users where AAPRatings.UserID={ObjectQualifier}Users.UserID and RatedUserID=@UserID and Posted is not null order by Posted desc")
-        Cmd.Parameters.AddWithValue("@UserID", UserID)
-        GetUserFeedbacks = Cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        GetUserFeedbacks = UserReader("select RatingID,AAPRatings.ItemID,Score,Comments,Posted,Username from AAPRatings,{ObjectQualifier}Users where AAPRatings.UserID={ObjectQualifier}Users.UserID and RatedUserID=@UserID and Posted is not null order by Posted desc", UserID)
     End Function
 
     Public Function GetRateOthers(ByVal UserID As Integer) As SqlDataReader
-        Dim Cmd As SqlCommand = Command("select RatingID,AAPRatings.ItemID,ItemName,Score,Comments,Username from AAPRatings,AAPItems,{ObjectQualifier}Users where AAPRatings.ItemID=AAPItems.ItemID and AAPRatings.RatedUserID={ObjectQualifier}Users.UserID and AAPRatings.UserID=@UserID and Posted is null order by RatingID")
-        Cmd.Parameters.AddWithValue("@UserID", UserID)
-        GetRateOthers = Cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        GetRateOthers = UserReader("select RatingID,AAPRatings.ItemID,ItemName,Score,Comments,Username from AAPRatings,AAPItems,{ObjectQualifier}Users where AAPRatings.ItemID=AAPItems.ItemID and AAPRatings.RatedUserID={ObjectQualifier}Users.UserID and AAPRatings.UserID=@UserID and Posted is null order by RatingID", UserID)
     End Function
 
     Public Sub Update(ByVal RatingID As Integer, ByVal Score As Integer, ByVal Comment As String)
