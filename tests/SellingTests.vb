@@ -1,0 +1,83 @@
+Imports System.Drawing
+Imports System.IO
+Imports Xunit
+
+' Jobs 12 and 13: selling an item with pictures, then editing, relisting and deleting it.
+Public Class SellingTests
+
+    ' A picture as a browser would upload it, drawn for the test.
+    Friend Shared Function Picture(ByVal Name As String, ByVal Width As Integer, ByVal Height As Integer) As String
+        Dim FileName As String = Path.Combine(Path.GetTempPath(), Name)
+        Using Bmp As New Bitmap(Width, Height)
+            Bmp.Save(FileName, Imaging.ImageFormat.Png)
+        End Using
+        Return FileName
+    End Function
+
+    ' Lists an item through the Sell screen in one category and returns its ItemID.
+    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal PictureFile As String = Nothing, Optional ByVal Featured As Boolean = False) As Integer
+        Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/Default.aspx")
+        Seller.SetField("lstSubCat", CStr(CategoryID))
+        Seller.Click("cmdAddCat")
+        Seller.SetField("ItemName", Name)
+        Seller.SetField("ItemDescription", "A fine " & Name)
+        Seller.SetField("StartPrice", StartPrice)
+        Seller.SetField("BuyItNow", BuyItNow)
+        Seller.Check("PaymentMethod1")
+        If Featured Then Seller.Check("Featured")
+        If PictureFile IsNot Nothing Then Seller.Attach("File1", PictureFile)
+        Seller.Click("cmdUpdate")
+        Dim ID As Integer = CInt(Site.Value("select max(ItemID) from AAPItems where ItemName=@p0", Name))
+        Assert.Contains("/tabid/1/ctl/AAPItemInfo/mid/1/ItemID/" & ID & "/Default.aspx", Seller.Page)
+        Return ID
+    End Function
+
+    <Fact>
+    Public Sub SellListsAnItemWithPictureThumbnailAndCategory()
+        Dim Seller As New Browser("seller")
+        Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Lamps")
+        Dim ID As Integer = Sell(Seller, "Brass lamp", Cat, "10", PictureFile:=Picture("lamp.png", 400, 300))
+        Assert.Contains("Your item is listed", Seller.Text)
+        Dim Item As DataRow = Site.Rows("select * from AAPItems where ItemID=@p0", ID).Rows(0)
+        Assert.Equal("lamp.png;", Item("ItemURL"))
+        Assert.Equal(2, CInt(Item("UserID")))
+        Assert.Equal("PayPal,", Item("Payment"))
+        Assert.Equal(Cat, CInt(Site.Value("select CategoryID from AAPItemCats where ItemID=@p0", ID)))
+        Using Thumb As Image = Image.FromFile(Path.Combine(Site.RunFolder, "site/AuctionPictures/" & ID & "/lamp.pngThumb.JPG"))
+            Assert.Equal(New Size(200, 150), Thumb.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SellWithoutACategoryIsRefused()
+        Dim Seller As New Browser("seller")
+        Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/Default.aspx")
+        Seller.SetField("ItemName", "Nowhere chair")
+        Seller.Click("cmdUpdate")
+        Assert.Contains("Please select a category", Seller.Text)
+        Assert.Equal(0, CInt(Site.Value("select count(*) from AAPItems where ItemName='Nowhere chair'")))
+    End Sub
+
+    <Fact>
+    Public Sub EditRelistAndDeleteAnOwnItem()
+        Dim Seller As New Browser("seller")
+        Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Vases")
+        Dim ID As Integer = Sell(Seller, "Blue vase", Cat, PictureFile:=Picture("vase.png", 50, 80))
+
+        Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/ItemID/" & ID & "/Default.aspx")
+        Assert.Contains("Blue vase", Seller.Page)
+        Seller.SetField("ItemName", "Green vase")
+        Seller.Click("cmdUpdate")
+        Assert.Equal("Green vase", Site.Value("select ItemName from AAPItems where ItemID=@p0", ID))
+
+        Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/RelistID/" & ID & "/Default.aspx")
+        Dim Relisted As Integer = CInt(Site.Value("select max(ItemID) from AAPItems where ItemName='Green vase'"))
+        Assert.NotEqual(ID, Relisted)
+        Assert.True(File.Exists(Path.Combine(Site.RunFolder, "site/AuctionPictures/" & Relisted & "/vase.pngThumb.JPG")))
+
+        Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/ItemID/" & ID & "/Default.aspx")
+        Seller.Click("cmdDelete")
+        Assert.Equal(0, CInt(Site.Value("select count(*) from AAPItems where ItemID=@p0", ID)))
+    End Sub
+
+End Class
