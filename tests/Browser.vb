@@ -10,7 +10,8 @@ Public Class Browser
 
     Public Const Site As String = "http://127.0.0.1"
 
-    Private ReadOnly Cookies As New CookieContainer
+    ' Cookies kept by hand: the item page's ItemIDs value holds commas, which CookieContainer splits.
+    Private ReadOnly Cookies As New Dictionary(Of String, String)
     Public Page As String = ""
     Public Address As Uri
     Public Fields As New List(Of KeyValuePair(Of String, String))
@@ -19,6 +20,10 @@ Public Class Browser
     Public Sub New(Optional ByVal User As String = Nothing)
         If User IsNot Nothing Then PostForm("/Login.aspx", "username=" & User)
     End Sub
+
+    Public Function Cookie(ByVal Name As String) As String
+        Return If(Cookies.ContainsKey(Name), Cookies(Name), Nothing)
+    End Function
 
     Public Function Open(ByVal Path As String) As String
         Return Send(New Uri(New Uri(Site), Path), Nothing, Nothing)
@@ -71,6 +76,14 @@ Public Class Browser
         Return Submit()
     End Function
 
+    ' Clicks an image button, at its top-left corner.
+    Public Function ClickImage(ByVal ID As String) As String
+        Dim Name As String = FieldName(ID)
+        Fields.Add(New KeyValuePair(Of String, String)(Name & ".x", "1"))
+        Fields.Add(New KeyValuePair(Of String, String)(Name & ".y", "1"))
+        Return Submit()
+    End Function
+
     ' Follows a __doPostBack link or auto-postback list (whose control ID ends the target).
     Public Function PostBack(ByVal ID As String, Optional ByVal Argument As String = "") As String
         Dim Target As Match = Regex.Match(Page, "__doPostBack\(\\?(?:'|&#39;)([^'&\\]*" & Regex.Escape(ID) & ")\\?(?:'|&#39;)")
@@ -103,8 +116,9 @@ Public Class Browser
 
     Private Function Send(ByVal Url As Uri, ByVal ContentType As String, ByVal Body As Byte()) As String
         Dim Request As HttpWebRequest = CType(WebRequest.Create(Url), HttpWebRequest)
-        Request.CookieContainer = Cookies
+        Request.AllowAutoRedirect = False
         Request.Timeout = 120000
+        Request.Headers.Add("Cookie", String.Join("; ", Cookies.Select(Function(C) C.Key & "=" & C.Value)))
         If Body IsNot Nothing Then
             Request.Method = "POST"
             Request.ContentType = ContentType
@@ -118,6 +132,19 @@ Public Class Browser
         Catch Ex As WebException When Ex.Response IsNot Nothing
             Response = CType(Ex.Response, HttpWebResponse)
         End Try
+        For Each SetCookie As String In Regex.Split(If(Response.Headers("Set-Cookie"), ""), ",(?=\s*[^;,=\s]+=)")
+            Dim Pair As Match = Regex.Match(SetCookie, "^\s*([^=]+)=([^;]*)")
+            If Not Pair.Success Then Continue For
+            If Pair.Groups(2).Value = "" OrElse Regex.IsMatch(SetCookie, "expires=[^;]*19\d\d", RegexOptions.IgnoreCase) Then
+                Cookies.Remove(Pair.Groups(1).Value)
+            Else
+                Cookies(Pair.Groups(1).Value) = Pair.Groups(2).Value
+            End If
+        Next
+        If Response.StatusCode = HttpStatusCode.Found OrElse Response.StatusCode = HttpStatusCode.MovedPermanently Then
+            Response.Close()
+            Return Send(New Uri(Url, Response.Headers("Location")), Nothing, Nothing)
+        End If
         Using Reader As New StreamReader(Response.GetResponseStream())
             Page = Reader.ReadToEnd()
         End Using

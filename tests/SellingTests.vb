@@ -15,7 +15,7 @@ Public Class SellingTests
     End Function
 
     ' Lists an item through the Sell screen in one category and returns its ItemID.
-    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal PictureFile As String = Nothing, Optional ByVal Featured As Boolean = False) As Integer
+    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal Featured As Boolean = False, Optional ByVal Pictures As String() = Nothing) As Integer
         Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/Default.aspx")
         Seller.SetField("lstSubCat", CStr(CategoryID))
         Seller.Click("cmdAddCat")
@@ -25,7 +25,9 @@ Public Class SellingTests
         Seller.SetField("BuyItNow", BuyItNow)
         Seller.Check("PaymentMethod1")
         If Featured Then Seller.Check("Featured")
-        If PictureFile IsNot Nothing Then Seller.Attach("File1", PictureFile)
+        For i As Integer = 1 To If(Pictures, {}).Length
+            Seller.Attach("File" & i, Pictures(i - 1))
+        Next
         Seller.Click("cmdUpdate")
         Dim ID As Integer = CInt(Site.Value("select max(ItemID) from AAPItems where ItemName=@p0", Name))
         Assert.Contains("/tabid/1/ctl/AAPItemInfo/mid/1/ItemID/" & ID & "/Default.aspx", Seller.Page)
@@ -36,7 +38,7 @@ Public Class SellingTests
     Public Sub SellListsAnItemWithPictureThumbnailAndCategory()
         Dim Seller As New Browser("seller")
         Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Lamps")
-        Dim ID As Integer = Sell(Seller, "Brass lamp", Cat, "10", PictureFile:=Picture("lamp.png", 400, 300))
+        Dim ID As Integer = Sell(Seller, "Brass lamp", Cat, "10", Pictures:={Picture("lamp.png", 400, 300)})
         Assert.Contains("Your item is listed", Seller.Text)
         Dim Item As DataRow = Site.Rows("select * from AAPItems where ItemID=@p0", ID).Rows(0)
         Assert.Equal("lamp.png;", Item("ItemURL"))
@@ -62,7 +64,7 @@ Public Class SellingTests
     Public Sub EditRelistAndDeleteAnOwnItem()
         Dim Seller As New Browser("seller")
         Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Vases")
-        Dim ID As Integer = Sell(Seller, "Blue vase", Cat, PictureFile:=Picture("vase.png", 50, 80))
+        Dim ID As Integer = Sell(Seller, "Blue vase", Cat, Pictures:={Picture("vase.png", 50, 80)})
 
         Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/ItemID/" & ID & "/Default.aspx")
         Assert.Contains("Blue vase", Seller.Page)

@@ -37,12 +37,12 @@ Public Module Site
             Select(Function(F) Mail(F)).Where(Function(M) M.Contains("To: " & ToAddress) AndAlso M.Contains(Holding)).ToList()
     End Function
 
+    ' A mail's headers and its body, decoded from base64 where the mail says so.
     Private Function Mail(ByVal FileName As String) As String
         Dim Message As String = File.ReadAllText(FileName)
-        If Message.Contains("Content-Transfer-Encoding: quoted-printable") Then
-            Message = System.Text.RegularExpressions.Regex.Replace(Message.Replace("=" & vbCrLf, ""), "=([0-9A-F]{2})", Function(M) ChrW(Convert.ToInt32(M.Groups(1).Value, 16)).ToString())
-        End If
-        Return Message
+        Dim Split As Integer = Message.IndexOf(vbCrLf & vbCrLf)
+        If Not Message.Substring(0, Split).Contains("Content-Transfer-Encoding: base64") Then Return Message
+        Return Message.Substring(0, Split) & vbCrLf & vbCrLf & Text.Encoding.UTF8.GetString(Convert.FromBase64String(Message.Substring(Split).Trim()))
     End Function
 
 End Module
