@@ -88,9 +88,21 @@ Public Class Browser
     Public Function PostBack(ByVal ID As String, Optional ByVal Argument As String = "") As String
         Dim Target As Match = Regex.Match(Page, "__doPostBack\(\\?(?:'|&#39;)([^'&\\]*" & Regex.Escape(ID) & ")\\?(?:'|&#39;)")
         If Not Target.Success Then Throw New InvalidOperationException("No postback " & ID & vbCrLf & Page)
-        SetField("__EVENTTARGET", Target.Groups(1).Value)
+        Return Raise(Target.Groups(1).Value, Argument)
+    End Function
+
+    ' Posts the form back as the page's script does for the control with this unique ID.
+    Public Function Raise(ByVal Target As String, ByVal Argument As String) As String
+        SetField("__EVENTTARGET", Target)
         SetField("__EVENTARGUMENT", Argument)
         Return Submit()
+    End Function
+
+    ' Follows the postback link that shows the given text (menus, link buttons).
+    Public Function PostBackLink(ByVal LinkText As String) As String
+        Dim Link As Match = Regex.Match(Page, "__doPostBack\(&#39;([^&]*)&#39;,&#39;([^&]*)&#39;\)""[^>]*>(?:&nbsp;)*" & Regex.Escape(LinkText) & "\b")
+        If Not Link.Success Then Throw New InvalidOperationException("No link " & LinkText & vbCrLf & Page)
+        Return Raise(Link.Groups(1).Value, Link.Groups(2).Value)
     End Function
 
     Public Function Submit() As String
@@ -148,7 +160,9 @@ Public Class Browser
         Using Reader As New StreamReader(Response.GetResponseStream())
             Page = Reader.ReadToEnd()
         End Using
-        Address = Response.ResponseUri
+        Address = Response.ResponseUri : File.AppendAllText("/tmp/pages.html", "
+=====" & Url.ToString() & "
+" & Page) 'DBG
         ReadForm()
         Return Page
     End Function
@@ -190,10 +204,11 @@ Public Class Browser
         Return If(M.Success, WebUtility.HtmlDecode(M.Groups(1).Value), Nothing)
     End Function
 
-    ' The page's text without tags, for checking what a reader sees.
+    ' The page's text as a reader sees it: no scripts or tags, spaces collapsed.
     Public ReadOnly Property Text As String
         Get
-            Return WebUtility.HtmlDecode(Regex.Replace(Regex.Replace(Page, "<script.*?</script>", "", RegexOptions.Singleline), "<[^>]+>", " "))
+            Dim Words As String = Regex.Replace(Regex.Replace(Page, "<script.*?</script>|<style.*?</style>", "", RegexOptions.Singleline), "</?(span|a|b|font|label)\b[^>]*>", "")
+            Return Regex.Replace(WebUtility.HtmlDecode(Regex.Replace(Words, "<[^>]+>", " ")), "\s+", " ")
         End Get
     End Property
 

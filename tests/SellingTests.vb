@@ -15,7 +15,7 @@ Public Class SellingTests
     End Function
 
     ' Lists an item through the Sell screen in one category and returns its ItemID.
-    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal Featured As Boolean = False, Optional ByVal Pictures As String() = Nothing) As Integer
+    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal Featured As Boolean = False, Optional ByVal Pictures As String() = Nothing, Optional ByVal Gallery As Boolean = False) As Integer
         Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/Default.aspx")
         Seller.SetField("lstSubCat", CStr(CategoryID))
         Seller.Click("cmdAddCat")
@@ -25,6 +25,7 @@ Public Class SellingTests
         Seller.SetField("BuyItNow", BuyItNow)
         Seller.Check("PaymentMethod1")
         If Featured Then Seller.Check("Featured")
+        If Gallery Then Seller.Check("Gallery")
         For i As Integer = 1 To If(Pictures, {}).Length
             Seller.Attach("File" & i, Pictures(i - 1))
         Next

@@ -5,6 +5,9 @@ Imports System.IO
 ' Test helper: the running site's tables (through the SQL Server stand-in) and its mail drop.
 Public Module Site
 
+    ' Told apart from the names earlier runs left in the same database.
+    Public ReadOnly Run As String = Now.ToString("HHmmss")
+
     Public ReadOnly RunFolder As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.run"))
 
     Public Function Rows(ByVal SQL As String, ParamArray Values As Object()) As DataTable

@@ -1,0 +1,104 @@
+Imports Xunit
+
+' Jobs 1 to 5: the main view, both category trees, featured and last-visited items.
+Public Class BrowseTests
+
+    <Fact>
+    Public Sub BrowseListsACategorysItemsFilteredSortedAndAsAGallery()
+        Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Bikes" & Site.Run)
+        CategoryTests.AddCategory(New Browser("host"), "Racing bikes", Cat)
+        Dim Seller As New Browser("seller")
+        Dim Racer As Integer = SellingTests.Sell(Seller, "Red racer", Cat, "30", Featured:=True, Gallery:=True, Pictures:={SellingTests.Picture("racer.png", 60, 40)})
+        SellingTests.Sell(Seller, "Blue tourer", Cat, BuyItNow:="50")
+
+        Dim Buyer As New Browser("buyer")
+        Buyer.Open("/tabid/1/Default.aspx")
+        Assert.Contains("Bikes" & Site.Run & "(2)", Buyer.Text)
+        Assert.Contains("Racing bikes", Buyer.Text)
+        Assert.Contains("/tabid/1/ctl/AAPItemAddEdit/mid/1/Default.aspx", Buyer.Page)
+        Buyer.PostBackLink("Bikes" & Site.Run)
+        Assert.Contains("Items found: 2", Buyer.Text)
+        Assert.Matches("background-color:#FFFFCC;"">[^<]*<img src='[^']*/AuctionPictures/" & Racer & "/racer.pngThumb.JPG'", Buyer.Page)
+        Assert.Equal("Bikes", CStr(Buyer.Cookie("CatID") = CStr(Cat)).Replace("True", "Bikes"))
+
+        ItemPageTests.Bid(New Browser("host"), Racer, "30")
+        Buyer.SetField("lstSort", "3")
+        Buyer.PostBack("lstSort")
+        Assert.True(Buyer.Text.IndexOf("Red racer") < Buyer.Text.IndexOf("Blue tourer"))
+        Buyer.SetField("txtSearch", "racer")
+        Buyer.PostBack("cmdGoPPC")
+        Assert.Contains("Items found: 1", Buyer.Text)
+        Assert.DoesNotContain("Blue tourer", Buyer.Text)
+        Buyer.SetField("txtSearch", "")
+        Buyer.PostBackLink("Buy Now")
+        Assert.Contains("Blue tourer", Buyer.Text)
+        Assert.DoesNotContain("Red racer", Buyer.Text)
+        Buyer.PostBackLink("Auction")
+        Buyer.SetField("lstView", "1")
+        Buyer.Raise(Buyer.FieldName("lstView") & "$1", "")
+        Assert.Matches("<a href='[^']*/ItemID/" & Racer & "/Default.aspx'><img src='[^']*racer.pngThumb.JPG", Buyer.Page)
+
+        Buyer.Open("/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now")
+        Assert.Matches(">Main</a> &gt<a [^>]*>Bikes" & Site.Run & "<", Buyer.Page)
+        Assert.Contains("Items found: 1 Item Title Price Bids Time Left", Buyer.Text)
+        Assert.Contains("Blue tourer", Buyer.Text)
+    End Sub
+
+    ' Expands a tree's root on the main page, as its expand link does, and returns the page.
+    Private Shared Function Expand(ByVal Buyer As Browser, ByVal Tree As Integer, ByVal Path As String) As String
+        Dim Target As String = Text.RegularExpressions.Regex.Matches(Buyer.Page, "name=""(ctl\d+)_LinksTreeView_ExpandStates""").Cast(Of Text.RegularExpressions.Match)().
+            Select(Function(M) M.Groups(1).Value).OrderBy(Function(Ctl) CInt(Ctl.Substring(3))).ElementAt(Tree)
+        Return Buyer.Raise(Target & "$LinksTreeView", "ec|" & Path)
+    End Function
+
+    <Fact>
+    Public Sub TreesShowAuctionAndBuyNowBranchesWithCountsAndLinks()
+        Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Stamps")
+        SellingTests.Sell(New Browser("seller"), "Penny black", Cat, BuyItNow:="90")
+        Dim Buyer As New Browser("buyer")
+        Buyer.Open("/tabid/1/Default.aspx")
+        Expand(Buyer, 0, "0")
+        Assert.Contains(">Auction<", Buyer.Page)
+        Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps</a>", Buyer.Page)
+        Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
+
+        Buyer.Open("/tabid/1/Default.aspx")
+        Expand(Buyer, 1, "1")
+        Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
+    End Sub
+
+    <Fact>
+    Public Sub FeaturedShowsTheFeaturedItemsOfTheLastCategory()
+        Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Coins" & Site.Run)
+        Dim Seller As New Browser("seller")
+        Dim Crown As Integer = SellingTests.Sell(Seller, "Gold crown", Cat, Featured:=True, Pictures:={SellingTests.Picture("crown.png", 20, 20)})
+        SellingTests.Sell(Seller, "Copper cent", Cat)
+        Dim Buyer As New Browser("buyer")
+        Buyer.Open("/tabid/1/Default.aspx")
+        Buyer.PostBackLink("Coins" & Site.Run)
+        Buyer.Open("/tabid/1/Default.aspx")
+        Dim Featured As String = Buyer.Page.Substring(Buyer.Page.IndexOf("DNNAuction Featured"))
+        Assert.Matches("/ctl/AAPItemInfo/mid/4/ItemID/" & Crown & "/Default.aspx'><img src='http://127.0.0.1/+AuctionPictures/" & Crown & "/crown.pngThumb.JPG' border=0><br />Gold crown", Featured)
+        Assert.DoesNotContain("Copper cent", Featured)
+        Buyer.Open("/tabid/1/ctl/AAPItemInfo/mid/4/ItemID/" & Crown & "/Default.aspx")
+        Assert.Contains("Gold crown", Buyer.Text)
+    End Sub
+
+    <Fact>
+    Public Sub LastVisitedStepsThroughTheVisitedItemsAndOpensOne()
+        Dim First As Integer = Site.NewItem(2, "Wooden horse")
+        Dim Second As Integer = Site.NewItem(2, "Rocking chair")
+        Dim Buyer As New Browser("buyer")
+        Buyer.Open("/tabid/1/ctl/AAPItemInfo/mid/1/ItemID/" & First & "/Default.aspx")
+        Buyer.Open("/tabid/1/ctl/AAPItemInfo/mid/1/ItemID/" & Second & "/Default.aspx")
+        Buyer.Open("/tabid/1/Default.aspx")
+        Assert.Contains("Item " & Second & " (1 of 2)", Buyer.Text)
+        Assert.Contains("Rocking chair", Buyer.Text)
+        Buyer.ClickImage("btnNext")
+        Assert.Contains("Item " & First & " (2 of 2)", Buyer.Text)
+        Buyer.ClickImage("ImageTop")
+        Assert.Contains("/ItemID/" & First & "/", Buyer.Address.ToString())
+        Assert.Contains("Wooden horse", Buyer.Text)
+    End Sub
+
+End Class
