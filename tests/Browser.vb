@@ -160,9 +160,7 @@ Public Class Browser
         Using Reader As New StreamReader(Response.GetResponseStream())
             Page = Reader.ReadToEnd()
         End Using
-        Address = Response.ResponseUri : File.AppendAllText("/tmp/pages.html", "
-=====" & Url.ToString() & "
-" & Page) 'DBG
+        Address = Response.ResponseUri
         ReadForm()
         Return Page
     End Function
