@@ -59,6 +59,8 @@ Public Class AAPCategoryAddEdit
         Dim CategoryList As DataSet= Categories.GetParentCategory(CategoryParent.Text)
         SubCategory.DataSource = CategoryList.Tables(0).DefaultView
         SubCategory.DataBind()
+        ' The choice posted from the old list is not carried onto the rebound one.
+        SubCategory.ClearSelection()
         ' Assumes the rebound rows include the chosen value; FindByValue returns Nothing when the
         ' value is absent.
         SubCategory.Items.FindByValue(CategoryParent.Text).Selected = True
@@ -154,6 +156,8 @@ Public Class AAPCategoryAddEdit
                 Navigation.Text = New AAPCategoriesDB().GetCategoryName(parentcat, parentlink, False, Localization.GetString("Main", LocalResourceFile))
                 SubCategory.DataSource = rb.GetParentCategory(CategoryParent.Text).Tables(0).DefaultView
                 SubCategory.DataBind()
+                ' The choice posted from the old list is not carried onto the rebound one.
+                SubCategory.ClearSelection()
                 SubCategory.Items.FindByValue(CategoryParent.Text).Selected = True
 
             End If

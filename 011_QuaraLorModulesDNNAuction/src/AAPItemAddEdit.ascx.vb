@@ -246,6 +246,8 @@ Public Class AAPItemAddEdit
         CategoryID.Text = SubCategory.SelectedItem.Value
         SubCategory.DataSource = objCat.GetParentCategory(CategoryID.Text).Tables(0).DefaultView
         SubCategory.DataBind()
+        ' The choice posted from the old list is not carried onto the rebound one.
+        SubCategory.ClearSelection()
         SubCategory.Items.FindByValue(CategoryID.Text).Selected = True
         lstSubCat.DataSource = objCat.GetCategories(CategoryID.Text).Tables(0).DefaultView
         lstSubCat.DataBind()
