@@ -41,7 +41,7 @@ Public Class CategoryTests
         Host.PostBack("SubCategory")
         Host.SetField("CategoryName", "Spades")
         Host.Click("cmdUpdate")
-        Assert.Equal(Top, CInt(Site.Value("select CategoryParent from AAPCategories where CategoryName='Spades'")))
+        Assert.Equal(Top, CInt(Site.Value("select CategoryParent from AAPCategories where CategoryID=(select max(CategoryID) from AAPCategories where CategoryName='Spades')")))
     End Sub
 
     <Fact>

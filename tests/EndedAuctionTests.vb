@@ -23,9 +23,10 @@ Public Class EndedAuctionTests
     <Fact>
     Public Sub ProcessingMailsWinnerLoserAndSellerChargesFeesAndMakesRatings()
         Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Pianos")
+        Dim Uprights As Integer = CategoryTests.AddCategory(New Browser("host"), "Uprights", Cat)
         Site.Rows("update AAPCategories set WinningBidFeePer=10, WinningBidFlatFee=1 where CategoryID=@p0", Cat)
-        Dim ID As Integer = SellingTests.Sell(New Browser("seller"), "Upright piano", Cat, "10")
-        Site.Rows("update AAPItems set CategoryID=@p0 where ItemID=@p1", Cat, ID)
+        Dim ID As Integer = SellingTests.Sell(New Browser("seller"), "Upright piano", Uprights, "10", Parent:=Cat)
+        Assert.Equal(Cat, CInt(Site.Value("select CategoryID from AAPItems where ItemID=@p0", ID)))
         ItemPageTests.Bid(New Browser("buyer"), ID, "20")
         ItemPageTests.Bid(New Browser("selleronly"), ID, "15")
         Dim Before As Double = CDbl(If(Site.Value("select Balance from AAPUsers where UserID=2"), 0.0))

@@ -14,9 +14,13 @@ Public Class SellingTests
         Return FileName
     End Function
 
-    ' Lists an item through the Sell screen in one category and returns its ItemID.
-    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal Featured As Boolean = False, Optional ByVal Pictures As String() = Nothing, Optional ByVal Gallery As Boolean = False) As Integer
+    ' Lists an item through the Sell screen in one category, found under Parent, and returns its ItemID.
+    Friend Shared Function Sell(ByVal Seller As Browser, ByVal Name As String, ByVal CategoryID As Integer, Optional ByVal StartPrice As String = "0", Optional ByVal BuyItNow As String = "0", Optional ByVal Featured As Boolean = False, Optional ByVal Pictures As String() = Nothing, Optional ByVal Gallery As Boolean = False, Optional ByVal Parent As Integer = 0) As Integer
         Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/Default.aspx")
+        If Parent <> 0 Then
+            Seller.SetField("SubCategory", CStr(Parent))
+            Seller.PostBack("SubCategory")
+        End If
         Seller.SetField("lstSubCat", CStr(CategoryID))
         Seller.Click("cmdAddCat")
         Seller.SetField("ItemName", Name)
