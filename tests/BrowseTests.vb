@@ -19,7 +19,7 @@ Public Class BrowseTests
         Buyer.PostBackLink("Bikes" & Site.Run)
         Assert.Contains("Items found: 2", Buyer.Text)
         Assert.Matches("background-color:#FFFFCC;"">[^<]*<img src='[^']*/AuctionPictures/" & Racer & "/racer.pngThumb.JPG'", Buyer.Page)
-        Assert.Equal("Bikes", CStr(Buyer.Cookie("CatID") = CStr(Cat)).Replace("True", "Bikes"))
+        Assert.Equal(CStr(Cat), Buyer.Cookie("CatID"))
 
         ItemPageTests.Bid(New Browser("host"), Racer, "30")
         Buyer.SetField("lstSort", "3")
