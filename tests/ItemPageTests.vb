@@ -86,7 +86,7 @@ Public Class ItemPageTests
         Assert.Contains("This item is being tracked", Buyer.Text)
         Assert.Equal(1, CInt(Site.Value("select count(*) from AAPWatchlists where ItemID=@p0 and UserID=3", ID)))
         Buyer.PostBack("WatchthisItem")
-        Assert.Contains("/ctl/AAPAllBuying/", Buyer.Address.ToString() & Buyer.Address.Query)
+        Assert.Contains("/ctl/AAPAllBuying/", Buyer.Address.AbsolutePath)
     End Sub
 
     <Fact>
