@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports Xunit
 
 ' Jobs 1 to 5: the main view, both category trees, featured and last-visited items.
@@ -44,11 +45,15 @@ Public Class BrowseTests
         Assert.Contains("Blue tourer", Buyer.Text)
     End Sub
 
-    ' Expands a tree's root on the main page, as its expand link does, and returns the page.
-    Private Shared Function Expand(ByVal Buyer As Browser, ByVal Tree As Integer, ByVal Path As String) As String
+    ' Expands a tree's root on the main page as its expand link does: a callback with the node's
+    ' path and value (TreeView_PopulateNode). Returns the answer, the rendered child nodes.
+    Private Shared Function Expand(ByVal Buyer As Browser, ByVal Tree As Integer, ByVal Path As String, ByVal Value As String) As String
+        Buyer.Open("/tabid/1/Default.aspx")
         Dim Target As String = Text.RegularExpressions.Regex.Matches(Buyer.Page, "name=""(ctl\d+)_LinksTreeView_ExpandStates""").Cast(Of Text.RegularExpressions.Match)().
             Select(Function(M) M.Groups(1).Value).OrderBy(Function(Ctl) CInt(Ctl.Substring(3))).ElementAt(Tree)
-        Return Buyer.Raise(Target & "$LinksTreeView", "ec|" & Path)
+        Buyer.Fields.Add(New KeyValuePair(Of String, String)("__CALLBACKID", Target & "$LinksTreeView"))
+        Buyer.Fields.Add(New KeyValuePair(Of String, String)("__CALLBACKPARAM", Path & "|" & Value & "|||"))
+        Return Buyer.Submit()
     End Function
 
     <Fact>
@@ -56,15 +61,20 @@ Public Class BrowseTests
         Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Stamps")
         SellingTests.Sell(New Browser("seller"), "Penny black", Cat, BuyItNow:="90")
         Dim Buyer As New Browser("buyer")
-        Buyer.Open("/tabid/1/Default.aspx")
-        Expand(Buyer, 0, "0")
+        Expand(Buyer, 0, "0", "Categories")
         Assert.Contains(">Auction<", Buyer.Page)
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps</a>", Buyer.Page)
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
 
-        Buyer.Open("/tabid/1/Default.aspx")
-        Expand(Buyer, 1, "1")
+        Expand(Buyer, 1, "0", "Auction")
+        Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps</a>", Buyer.Page)
+        Expand(Buyer, 1, "1", "Buy Now")
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
+
+        ' The trees' start-up script runs after the menus': Mono's List-mode menu script keeps one
+        ' table of item paths for the whole page, so a second such menu throws and stops it.
+        Buyer.Open("/tabid/1/Default.aspx")
+        Assert.True(Text.RegularExpressions.Regex.Matches(Buyer.Page, "new Sys.WebForms.Menu\b").Count <= 1)
     End Sub
 
     <Fact>

@@ -28,4 +28,14 @@ Public Class Hosted
         Return New ItemsDB().Submitbuyitnow(ItemID, UserID, Quantity)
     End Function
 
+    ' The format's text after the item name is filled in, or Nothing when it could not be loaded.
+    Public Function LoadEmailFormatOld(ByVal Url As String) As String
+        Request()
+        Dim Mail As New HTMLEmail
+        If Not Mail.loademailformatOld(Url) Then Return Nothing
+        Mail.newHTML()
+        Mail.replacehtml("itemname", "Old kettle")
+        Return Mail.HTML
+    End Function
+
 End Class

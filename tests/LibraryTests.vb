@@ -108,11 +108,9 @@ Public Class LibraryTests
 
     <Fact>
     Public Sub OldMailFormatLoaderFetchesTheFormatByUrl()
-        Dim Mail As New HTMLEmail
-        Assert.True(Mail.loademailformatOld(Browser.Site & "/DesktopModules/DNNAuction/EmailFormats/Winner.htm"))
-        Mail.newHTML()
-        Mail.replacehtml("itemname", "Old kettle")
-        Assert.Contains("<a href=""<itemurl>"">Old kettle</a>", Mail.HTML)
+        ' Inside the site, as module code runs: CreateObject finds the class only beside the module.
+        Dim HTML As String = Hosted.Start().LoadEmailFormatOld(Browser.Site & "/DesktopModules/DNNAuction/EmailFormats/Winner.htm")
+        Assert.Contains("<a href=""<itemurl>"">Old kettle</a>", HTML)
     End Sub
 
 End Class

@@ -68,7 +68,7 @@ namespace QuaraLor.Modules.DNNAuction
 
         /// <summary>
         /// Runs for each node the TreeView marks for on-demand loading. Only root nodes (depth 0)
-        /// are filled here; any root whose text is not exactly "Auction" is treated as the
+        /// are filled here; any root whose value (its text) is not exactly "Auction" is treated as the
         /// fixed-price branch.
         /// </summary>
         public void PopulateNode(Object sender, TreeNodeEventArgs e)
@@ -79,7 +79,7 @@ namespace QuaraLor.Modules.DNNAuction
             if (nodeDepth == 0)
             {
 
-                if (e.Node.Text == "Auction")
+                if (e.Node.Value == "Auction")
                 {
                     PopulateCategories(e.Node, 0, "Auction");
                 }

@@ -2,7 +2,7 @@
 <asp:Label ID="Message" runat="server" Visible="false" />
 <asp:Label ID="CategoryID" runat="server" Visible="false" />
 <asp:Label ID="AuctionType" runat="server" Visible="false" />
-<asp:Menu ID="Menu" runat="server" Orientation="Horizontal">
+<asp:Menu ID="Menu" runat="server" Orientation="Horizontal" RenderingMode="Table">
   <Items><asp:MenuItem Text="My Auction" Selectable="false" /></Items>
 </asp:Menu>
 <asp:Label ID="Navigation" runat="server" Visible="false" />
@@ -12,12 +12,12 @@
   <asp:Label ID="SearchCounter" runat="server" />
 </div>
 <asp:Panel ID="CategoriesPanel" runat="server" Visible="false">
-  <asp:Menu ID="MenuCategory" runat="server" />
+  <asp:Menu ID="MenuCategory" runat="server" RenderingMode="Table" />
 </asp:Panel>
 <asp:Table ID="tabView" runat="server" Visible="false">
   <asp:TableRow>
     <asp:TableCell>
-      <asp:Menu ID="MenuAAB" runat="server" Orientation="Horizontal" Visible="false">
+      <asp:Menu ID="MenuAAB" runat="server" Orientation="Horizontal" RenderingMode="Table" Visible="false">
         <Items>
           <asp:MenuItem Text="Auction" Value="Auction" />
           <asp:MenuItem Text="Buy Now" Value="Buy Now" />
