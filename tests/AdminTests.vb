@@ -22,7 +22,7 @@ Public Class AdminTests
         Dim Mails As Integer = Site.Mails("host@example.com", "balance due").Count
         Host.Click("cmdSend")
         Assert.Contains("Payment Notices sent", Host.Text)
-        Assert.Contains("7.25", Site.Mails("buyeronly@example.com", "balance due").Last())
+        Assert.Contains("balance due of $7.25.", Site.Mails("buyeronly@example.com", "balance due").Last())
         Assert.Equal(Mails, Site.Mails("host@example.com", "balance due").Count)
     End Sub
 

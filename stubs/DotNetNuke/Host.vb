@@ -62,6 +62,8 @@ Namespace DotNetNuke.Framework
             Holder.Controls.Add(New LiteralControl(SignInLink()))
             Dim Controls As List(Of ModuleControl) = ReadManifest()
             Dim Ctl As String = Request.QueryString("ctl")
+            ' DNN gives a module's settings screen to its editors only: anyone else gets the main view.
+            If String.Equals(Ctl, "Settings", StringComparison.OrdinalIgnoreCase) AndAlso Not Entities.Users.UserController.GetCurrentUserInfo().IsSuperUser Then Ctl = ""
             If String.IsNullOrEmpty(Ctl) Then
                 For Each M As ModuleControl In Controls.Where(Function(c) c.Key = "")
                     AddModule(Holder, M)
@@ -105,7 +107,7 @@ Namespace DotNetNuke.Framework
                     If Action.Visible Then Links.Add("<a class=""Action"" href=""" & HttpUtility.HtmlAttributeEncode(Action.Url) & """>" & HttpUtility.HtmlEncode(Action.Title) & "</a>")
                 Next
             End If
-            If M.ModuleId = 1 AndAlso M.Key = "" Then
+            If M.ModuleId = 1 AndAlso M.Key = "" AndAlso Entities.Users.UserController.GetCurrentUserInfo().IsSuperUser Then
                 Links.Add("<a class=""Action"" href=""" & Common.Globals.ApplicationPath & "/tabid/" & Common.Globals.TabId & "/ctl/Settings/mid/1/Default.aspx"">Settings</a>")
             End If
             Actions.Controls.Add(New LiteralControl("<div class=""Actions"">" & String.Join(" | ", Links) & "</div>"))

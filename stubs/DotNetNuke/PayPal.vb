@@ -1,5 +1,5 @@
 ' Stands in for PayPal's IPN verification address: answers INVALID to every notice posted back,
-' unless a test's own call (?answer=VERIFIED) has set it to answer VERIFIED. Not PayPal's code.
+' unless a test's own GET (?answer=VERIFIED) has set it to answer VERIFIED. Not PayPal's code.
 Imports System.Web
 
 Namespace PayPalStandIn
@@ -15,7 +15,8 @@ Namespace PayPalStandIn
         End Property
 
         Public Sub ProcessRequest(ByVal Context As HttpContext) Implements IHttpHandler.ProcessRequest
-            If Context.Request.QueryString("answer") IsNot Nothing Then
+            ' Only a test's own GET sets the answer; a posted notice (the module's verification) only reads it.
+            If Context.Request.HttpMethod = "GET" AndAlso Context.Request.QueryString("answer") IsNot Nothing Then
                 Answer = If(Context.Request.QueryString("answer") = "VERIFIED", "VERIFIED", "INVALID")
             End If
             Context.Response.ContentType = "text/plain"
