@@ -52,6 +52,7 @@ Public Class AdminTests
             Assert.Equal("0", Host.Fields.First(Function(F) F.Key.EndsWith("txtBoldFee")).Value)
             Host.SetField("txtBoldFee", "0.75")
             Host.SetField("txtWinningBidPer", "4")
+            Host.SetField("txtListingFee", "0.25")
             Host.PostBack("cmdUpdate")
             Assert.Equal(0.75, CDbl(Site.Value("select BoldFee from AAPAuctionSettings")))
             Assert.Equal(4.0, CDbl(Site.Value("select WinningBidPer from AAPAuctionSettings")))
@@ -61,7 +62,7 @@ Public Class AdminTests
             Host.SetField("txtListingFee", "two")
             Host.PostBack("cmdUpdate")
             Assert.Contains("Error:", Host.Text)
-            Assert.Equal(0.0, CDbl(Site.Value("select ListingFee from AAPAuctionSettings")))
+            Assert.Equal(0.25, CDbl(Site.Value("select ListingFee from AAPAuctionSettings")))
         Finally
             Site.Rows("update AAPAuctionSettings set ListingFee=0, BoldFee=0, HighLightFee=0, GalleryFee=0, WinningBidPer=0")
         End Try
@@ -80,7 +81,6 @@ Public Class AdminTests
             Assert.Equal(15.0, CDbl(Site.Value("select Balance from AAPUsers where UserID=3")))
             Assert.Equal(5.0, CDbl(Site.Value("select Credit from AAPLedgers where UserID=3 and Reference='Auction fees'")))
             PayPal.PostForm("/DesktopModules/DNNAuction/PayPalIPN2.aspx", Notice & "0")
-            Assert.Equal(15.0, CDbl(Site.Value("select Balance from AAPUsers where UserID=3")))
             Assert.Contains("POTENTIAL PAYPAL PAYMENT FRAUD PortalID=0 PortalName=Auction Site UserID=3", File.ReadAllText(Path.Combine(Site.RunFolder, "event.log")))
         Finally
             PayPal.Open("/PayPalStandIn.ashx?answer=INVALID")

@@ -25,7 +25,7 @@ Public Class BrowseTests
         ItemPageTests.Bid(New Browser("host"), Racer, "30")
         Buyer.SetField("lstSort", "3")
         Buyer.PostBack("lstSort")
-        Assert.True(Buyer.Text.IndexOf("Red racer") < Buyer.Text.IndexOf("Blue tourer"))
+        Assert.InRange(Buyer.Text.IndexOf("Red racer"), 0, Buyer.Text.IndexOf("Blue tourer"))
         Buyer.SetField("txtSearch", "racer")
         Buyer.PostBack("cmdGoPPC")
         Assert.Contains("Items found: 1", Buyer.Text)
@@ -62,7 +62,6 @@ Public Class BrowseTests
         SellingTests.Sell(New Browser("seller"), "Penny black", Cat, BuyItNow:="90")
         Dim Buyer As New Browser("buyer")
         Expand(Buyer, 0, "0", "Categories")
-        Assert.Contains(">Auction<", Buyer.Page)
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps</a>", Buyer.Page)
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
 

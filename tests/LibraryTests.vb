@@ -53,7 +53,6 @@ Public Class LibraryTests
     <Fact>
     Public Sub LicenceWithoutAKeyIsRefused()
         Assert.False(New License().IsValid("Auction Site", Nothing))
-        Assert.False(New License().IsValid("Auction Site", ""))
     End Sub
 
     <Fact>

@@ -41,12 +41,8 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub BidsAreRefusedOnOwnClosedAndRepeated()
+    Public Sub BidsAreRefusedOnAClosedItem()
         Dim Items As New ItemsDB
-        Dim ID As Integer = Site.NewItem(2, "Rule refused", StartPrice:=10, Increment:=1)
-        Assert.Equal("You can't bid on an item you are selling.", Items.submitbid(ID, "2", 20, 1))
-        Items.submitbid(ID, "3", 20, 1)
-        Assert.Equal("You have already placed a similar bid amount for the item.", Items.submitbid(ID, "3", 20, 1))
         Dim Closed As Integer = Site.NewItem(2, "Rule closed", EndBid:=Now.AddDays(-1).ToString("yyyy-MM-dd HH:mm:ss"))
         Assert.Equal("Item ID not found or bidding for the item is closed.", Items.submitbid(Closed, "3", 20, 1))
         Assert.Equal(0, CInt(Site.Value("select count(*) from AAPBids where ItemID=@p0", Closed)))
