@@ -1,4 +1,5 @@
 Imports System.Collections.Generic
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ' Jobs 1 to 5: the main view, both category trees, featured and last-visited items.
@@ -56,6 +57,15 @@ Public Class BrowseTests
         Return Buyer.Submit()
     End Function
 
+    ' Expands a root of the C# tree as its image (ec|path) or its text (sel|path) does: a postback
+    ' that fills it on the server (Mono's callback answer would number the second root's nodes as
+    ' the first's).
+    Private Shared Sub ExpandByPostBack(ByVal Buyer As Browser, ByVal Argument As String)
+        Buyer.Open("/tabid/1/Default.aspx")
+        Dim Link As Match = Regex.Match(Buyer.Page, "__doPostBack\(&#39;(ctl\d+\$LinksTreeView)&#39;,&#39;(" & Regex.Escape(Argument) & ")&#39;\)")
+        Buyer.Raise(Link.Groups(1).Value, Link.Groups(2).Value)
+    End Sub
+
     <Fact>
     Public Sub TreesShowAuctionAndBuyNowBranchesWithCountsAndLinks()
         Dim Cat As Integer = CategoryTests.AddCategory(New Browser("host"), "Stamps")
@@ -65,10 +75,10 @@ Public Class BrowseTests
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps</a>", Buyer.Page)
         Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
 
-        Expand(Buyer, 1, "0", "Auction")
-        Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps</a>", Buyer.Page)
-        Expand(Buyer, 1, "1", "Buy Now")
-        Assert.Contains("<a href='/tabid/1/Default.aspx?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps(1)</a>", Buyer.Page)
+        ExpandByPostBack(Buyer, "ec|0")
+        Assert.Matches("_LinksTreeView_0_\d+_txt""[^>]*><a href='/tabid/1/Default.aspx\?CategoryID=" & Cat & "&AuctionType=Auction'>Stamps<", Buyer.Page)
+        ExpandByPostBack(Buyer, "sel|1")
+        Assert.Matches("_LinksTreeView_1_\d+_txt""[^>]*><a href='/tabid/1/Default.aspx\?CategoryID=" & Cat & "&AuctionType=Buy Now'>Stamps\(1\)<", Buyer.Page)
 
         ' The trees' start-up script runs after the menus': Mono's List-mode menu script keeps one
         ' table of item paths for the whole page, so a second such menu throws and stops it.
