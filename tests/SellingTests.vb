@@ -78,6 +78,9 @@ Public Class SellingTests
         Assert.Equal("Green vase", Site.Value("select ItemName from AAPItems where ItemID=@p0", ID))
 
         Seller.Open("/tabid/1/ctl/AAPItemAddEdit/mid/1/RelistID/" & ID & "/Default.aspx")
+        ' The browser's refresh of the page it was left on lists no second copy.
+        Seller.Open(Seller.Address.PathAndQuery)
+        Assert.Equal(2, CInt(Site.Value("select count(*) from AAPItems where ItemName='Green vase'")))
         Dim Relisted As Integer = CInt(Site.Value("select max(ItemID) from AAPItems where ItemName='Green vase'"))
         Assert.NotEqual(ID, Relisted)
         Assert.True(File.Exists(Path.Combine(Site.RunFolder, "site/AuctionPictures/" & Relisted & "/vase.pngThumb.JPG")))

@@ -29,7 +29,7 @@ Public Class AllSelling
         SQL = "select TotalBids from AAPItems where ItemID=" & ID & " and TotalBids>0"
         oDR = Conn.SQLdataset(SQL)
         If oDR.Tables(0).DefaultView.Count = 0 Then
-            SQL = "delete from  AAPItems where ItemID=" & ID.ToString
+            SQL = "delete from  AAPItems where ItemID=" & ID.ToString & " and UserID=" & UserID
             Conn = New ConnectDB
             Conn.SQLExecute(SQL)
             DeleteItem = True

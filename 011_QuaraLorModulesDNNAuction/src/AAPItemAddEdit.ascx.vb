@@ -151,14 +151,19 @@ Public Class AAPItemAddEdit
         Dim strSQL As String
         ItemID = Request.Params("ItemID")
         Dim myDetails As ItemsDB.ItemDetails
-        If RelistID > 0 Then
+        ' Only the user's own item is relisted.
+        If RelistID > 0 AndAlso New ItemsDB().GetItemDetails(RelistID).UserID = CStr(UserId) Then
             myDetails = New ItemsDB().GetItemDetails(RelistID)
             With myDetails
                 ItemID = New ItemsDB().AddItem2(.CategoryID, .ItemName, .ItemDescription, True, .Quantity, .Days, .StartPrice, .ReservePrice, .IncrementBid, .BuyItNow, .Location, .Payment, .Delivery, .DeliveryFee, .Featured, .Bold, .Highlight, .Gallery, .ItemURL)
 
             End With
             CopyFiles(Server.MapPath("AuctionPictures") & "/" & RelistID.ToString & "/", Server.MapPath("AuctionPictures") & "/" & ItemID.ToString & "/")
+            ' The new item is edited at its own address, so a refresh does not relist again.
+            Response.Redirect(EditUrl("ItemID", ItemID.ToString, "AAPItemAddEdit"), True)
         End If
+        ' Another user's item is not loaded: the form lists a new item instead.
+        If ItemID <> 0 AndAlso New ItemsDB().GetItemDetails(ItemID).UserID <> CStr(UserId) Then ItemID = 0
 
         lblItemID.Text = ItemID
 
@@ -326,7 +331,8 @@ Public Class AAPItemAddEdit
     Private Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         Try
             Dim _dbItems As ItemsDB = New ItemsDB
-            _dbItems.Delete(ItemID)
+            ' The item the page loaded, which is 0 unless it is the user's own.
+            _dbItems.Delete(lblItemID.Text)
             Response.Redirect(NavigateURL(), True)
         Catch exc As Exception    ' Module failed to load
             ProcessModuleLoadException(Me, exc)
