@@ -53,6 +53,13 @@ Public Class SellingTests
         Using Thumb As Image = Image.FromFile(Path.Combine(Site.RunFolder, "site/AuctionPictures/" & ID & "/lamp.pngThumb.JPG"))
             Assert.Equal(New Size(200, 150), Thumb.Size)
         End Using
+
+        ' A file that is not a picture is left out, and the item is listed without it.
+        Dim Notes As String = Path.Combine(Path.GetTempPath(), "notes.txt")
+        File.WriteAllText(Notes, "Not a picture")
+        Dim Plain As Integer = Sell(Seller, "Plain lamp", Cat, Pictures:={Notes})
+        Assert.False(File.Exists(Path.Combine(Site.RunFolder, "site/AuctionPictures/" & Plain & "/notes.txt")))
+        Assert.True(IsDBNull(Site.Value("select ItemURL from AAPItems where ItemID=@p0", Plain)))
     End Sub
 
     <Fact>

@@ -333,6 +333,8 @@ If FileX.PostedFile.FileName.Length > 0 Then
 
 
             FileName = GetFileNameOnly(FileX.PostedFile.FileName)
+            ' Only pictures are kept: any other file would be served from the site as it is.
+            If Array.IndexOf({".jpg", ".jpeg", ".gif", ".png", ".bmp"}, LCase(IO.Path.GetExtension(FileName))) < 0 Then Return ""
 
             FileX.PostedFile.SaveAs(fname & FileName)
 
@@ -417,7 +419,7 @@ End Sub
 
 Private Function GetFileNameOnly(ByVal FN As String) As String
 
-    GetFileNameOnly = FN.Substring(InStrRev(FN, "\"))
+    GetFileNameOnly = IO.Path.GetFileName(FN.Substring(InStrRev(FN, "\")))
 
 End Function
 
