@@ -98,7 +98,10 @@ Public Class LibraryTests
         Dim Web As Hosted = Hosted.Start()
         Assert.Equal("Buy It Now", Web.Submitbuyitnow(ID, 3, 1))
         Assert.False(CBool(Site.Value("select Informed from AAPItems where ItemID=@p0", ID)))
+        ' The seller raises the price; the first buyer keeps the price paid.
+        Site.Rows("update AAPItems set BuyItNow=12 where ItemID=@p0", ID)
         Assert.Equal("Buy It Now", Web.Submitbuyitnow(ID, 4, 1))
+        Assert.Equal(10.0, CDbl(Site.Value("select Bid from AAPItemBids where ItemID=@p0 and UserID=3", ID)))
         Assert.True(CBool(Site.Value("select Informed from AAPItems where ItemID=@p0", ID)))
         Assert.Equal(2, CInt(Site.Value("select TotalBids from AAPItems where ItemID=@p0", ID)))
         Assert.Equal("Quantity is over the limit", Web.Submitbuyitnow(ID, 1, 1))

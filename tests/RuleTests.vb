@@ -41,6 +41,15 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub BidsThatLeaveQuantityOverKeepTheCurrentBid()
+        Dim Items As New ItemsDB
+        Dim ID As Integer = Site.NewItem(2, "Rule dozen", StartPrice:=10, Increment:=1, Quantity:=3)
+        Items.submitbid(ID, "3", 20, 1)
+        Assert.Equal("Highest Bid", Items.submitbid(ID, "4", 15, 1))
+        Assert.Equal(10.0, CurrentBid(ID))
+    End Sub
+
+    <Fact>
     Public Sub BidsAreRefusedOnAClosedItem()
         Dim Items As New ItemsDB
         Dim Closed As Integer = Site.NewItem(2, "Rule closed", EndBid:=Now.AddDays(-1).ToString("yyyy-MM-dd HH:mm:ss"))

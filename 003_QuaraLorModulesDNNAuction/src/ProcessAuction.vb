@@ -92,6 +92,7 @@ Public Class ProcessAuction
                     H.replacehtml("selleremail", "<a href=""mailto:" & HttpUtility.HtmlEncode(CStr(oUserReader("Email"))) & """>" & HttpUtility.HtmlEncode(CStr(oUserReader("Email"))) & "</a>")
                     H.send()
                 End If
+                obuyeds.Close()
             End With
         Next
         FinalPrice = oitem.CurrentBid
@@ -221,7 +222,7 @@ Public Class ProcessAuction
         "CAST(ItemDescription AS char(400)) AS ItemDescription"
         SQL = "select " & SD & " from AAPItems where " & _
         " EndBid<='" & New ConnectDB().ymd(Now) & "' " & _
-        " and Informed=0 "
+        " and Informed=0 order by " & System.Text.RegularExpressions.Regex.Replace(SortBy, "[^\w\s,\.]", "")
         Dim Conn As New ConnectDB
         GetAuctionsThatEnded = Conn.SQLdataset(SQL)
     End Function

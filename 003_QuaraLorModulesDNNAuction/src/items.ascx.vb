@@ -447,7 +447,7 @@ End If
 
     Call New ConnectDB().SQLExecute(txt)
 
-    txt = "select top 1 * from AAPItems order by Itemid desc"
+    txt = "select top 1 * from AAPItems where UserID=" & userid & " order by Itemid desc"
 
     Dim Ds As DataSet = New ConnectDB().SQLDataSet(txt)
     Dim ItemID = Ds.Tables(0).Rows(0).Item("ItemID")
@@ -479,7 +479,7 @@ Public Function AddItem2(ByVal CategoryID As String, ByVal ItemName As String, B
 
     Call New ConnectDB().SQLExecute(txt)
 
-    txt = "select top 1 * from AAPItems order by Itemid desc"
+    txt = "select top 1 * from AAPItems where UserID=" & userid & " order by Itemid desc"
 
     Dim Ds As DataSet = New ConnectDB().SQLDataSet(txt)
     Dim ItemID = Ds.Tables(0).Rows(0).Item("ItemID")
@@ -604,7 +604,7 @@ If itm.BuyItNow <> 0 Then
 
         dr.Close()
 
-        txt = "update AAPitembids set Bid=" & itm.BuyItNow.ToString & " where ItemID=" & ItemID
+        txt = "update AAPitembids set Bid=" & itm.BuyItNow.ToString & " where ItemID=" & ItemID & " and UserID=" & UserID
         Call New ConnectDB().SQLExecute(txt)
 
         txt = "insert into AAPbids (ItemID,UserID,Bid,OProxyBid,Quantity,Posted) values (" & ItemID & "," & UserID & "," & itm.BuyItNow.ToString & "," & itm.BuyItNow.ToString & "," & Quantity.ToString & ",'" & New ConnectDB().ymd(Now) & "')"
@@ -829,6 +829,7 @@ Dim dr, jbiddr As SqlDataReader
         ItemQTY = dr("Quantity")
         BQty = ItemQTY > 1
 
+        jbiddr.Close()
         jbiddr = New ConnectDB().SQLDataReader1(txt)
 
         WinningBid = 0
@@ -906,7 +907,7 @@ Dim dr, jbiddr As SqlDataReader
 
         Else
 
-            If WinningBid = 0 Then
+            If dr("CurrentBid") = 0 Then
                 WinningBid = dr("IncrementBid")
             Else
                 WinningBid = dr("CurrentBid")
