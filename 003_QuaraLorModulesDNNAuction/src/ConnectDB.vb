@@ -59,8 +59,11 @@ Public Class ConnectDB
         Dim DataAdapter As SqlDataAdapter = New SqlDataAdapter
         DataAdapter.SelectCommand = MyCommand
         Dim DSPageData As New DataSet
-        DataAdapter.Fill(DSPageData, "Data")
-        MyConnection.Close()
+        Try
+            DataAdapter.Fill(DSPageData, "Data")
+        Finally
+            MyConnection.Close()
+        End Try
         Return DSPageData
     End Function
 
@@ -89,8 +92,11 @@ Public Class ConnectDB
         MyConnection = ConnectDB()
         MyCommand = New SqlCommand(SQL, MyConnection)
         MyConnection.Open()
-        MyCommand.ExecuteNonQuery()
-        MyConnection.Close()
+        Try
+            MyCommand.ExecuteNonQuery()
+        Finally
+            MyConnection.Close()
+        End Try
 
     End Sub
 

@@ -16,7 +16,7 @@ Public Class ShowItem
         For nCounter = 0 To UBound(cText)
             cSearch = Replace(LCase(cText(nCounter)), "+", " ")
             If Left(cSearch, 1) = """" Then
-                cSearch = Mid(cSearch, 2, cSearch.Length - 2)
+                cSearch = Mid(cSearch, 2, Math.Max(cSearch.Length - 2, 0))
             End If
             cExist = LCase(cDescr)
             nStart = InStr(cExist, cSearch)

@@ -150,7 +150,6 @@ If Not SearchText = "" Then
 
     For counter = 0 To limit
         word2 = Replace(LCase(SearchAr(counter)), "+", " ")
-        word2 = Replace(Word2, "'", "''")
         If Left(word2, 1) = "-" Then
             word2 = Mid(word2, 2)
             logic = "NOT"
@@ -262,7 +261,6 @@ If Not SearchText = "" Then
 
     For counter = 0 To limit
         word2 = Replace(LCase(SearchAr(counter)), "+", " ")
-        word2 = Replace(Word2, "'", "''")
         If Left(word2, 1) = "-" Then
             word2 = Mid(word2, 2)
             logic = "NOT"
