@@ -46,6 +46,21 @@ Public Class BrowseTests
         Assert.Contains("Blue tourer", Buyer.Text)
     End Sub
 
+    <Fact>
+    Public Sub BuyerOnlyAndSellerOnlyUsersGetTheirOwnMenus()
+        Dim Buyer As New Browser("buyeronly")
+        Buyer.Open("/tabid/1/Default.aspx")
+        Buyer.PostBackLink("Items Won")
+        Assert.Equal("/tabid/1/ctl/AAPAllBuying/mid/1/p/2/Default.aspx", Buyer.Address.AbsolutePath)
+        Buyer.Open("/tabid/1/Default.aspx")
+        Buyer.PostBackLink("My Feedback")
+        Assert.Equal("/tabid/1/ctl/AAPFeedback/mid/1/Default.aspx", Buyer.Address.AbsolutePath)
+        Dim Seller As New Browser("selleronly")
+        Seller.Open("/tabid/1/Default.aspx")
+        Seller.PostBackLink("Unsold")
+        Assert.Equal("/tabid/1/ctl/AAPAllSelling/mid/1/p/2/Default.aspx", Seller.Address.AbsolutePath)
+    End Sub
+
     ' Expands a tree's root on the main page as its expand link does: a callback with the node's
     ' path and value (TreeView_PopulateNode). Returns the answer, the rendered child nodes.
     Private Shared Function Expand(ByVal Buyer As Browser, ByVal Tree As Integer, ByVal Path As String, ByVal Value As String) As String

@@ -45,21 +45,21 @@ Public Class MenuClass
         IsAdmin = DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.IsSuperUser
         EditURL = RemovePopup(EditURL)
         If userID > 0 Then
-            If New DotNetNuke.Entities.Users.UserInfo().IsInRole("Auction Buyer Only") And Not IsAdmin = True Then
+            If DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.IsInRole("Auction Buyer Only") And Not IsAdmin = True Then
                 '"BUYER MENU"
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("Default", "AAPFeedback"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items I Didn't Win", SharedResources), Replace(EditURL("AAPAllBuying"), "Default.aspx", "p/3/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items Won", SharedResources), Replace(EditURL("AAPAllBuying"), "Default.aspx", "p/2/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Bidding", SharedResources), Replace(EditURL("AAPAllBuying"), "Default.aspx", "p/1/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Watching", SharedResources), Replace(EditURL("AAPAllBuying"), "Default.aspx", "p/0/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Ledger", SharedResources), EditURL("AAPLedger"))
-            ElseIf New DotNetNuke.Entities.Users.UserInfo().IsInRole("Auction Seller Only") And Not IsAdmin = True Then
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items I Didn't Win", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/3/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items Won", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/2/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Bidding", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/1/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Watching", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/0/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Ledger", SharedResources), EditURL.Replace("/Edit/", "/AAPLedger/"))
+            ElseIf DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.IsInRole("Auction Seller Only") And Not IsAdmin = True Then
                 '"SELLER MENU"
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL("AAPFeedback"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Unsold", SharedResources), Replace(EditURL("AAPAllSelling"), "Default.aspx", "p/2/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sold", SharedResources), Replace(EditURL("AAPAllSelling"), "Default.aspx", "p/1/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Selling", SharedResources), Replace(EditURL("AAPAllSelling"), "Default.aspx", "p/0/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sell an Item", SharedResources), EditURL("AAPItemAddEdit"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Unsold", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/2/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sold", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/1/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Selling", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/0/Default.aspx"))
+                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sell an Item", SharedResources), EditURL.Replace("/Edit/", "/AAPItemAddEdit/"))
             Else
                 xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
                 xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("All Selling", SharedResources), EditURL.Replace("/Edit/", "/AAPAllSelling/"))
