@@ -28,6 +28,11 @@ Public Class Hosted
         Return New ItemsDB().Submitbuyitnow(ItemID, UserID, Quantity)
     End Function
 
+    Public Function SendMail(ByVal Email As String, ByVal Subject As String, ByVal Body As String) As Boolean
+        Request()
+        Return New SendMail().SendMail(Email, Subject, Body)
+    End Function
+
     ' The format's text after the item name is filled in, or Nothing when it could not be loaded.
     Public Function LoadEmailFormatOld(ByVal Url As String) As String
         Request()

@@ -103,6 +103,7 @@ Public Class ItemPageTests
         Assert.Contains("Your question was sent to the Seller", Buyer.Text)
         Assert.NotEmpty(Site.Mails("seller@example.com", "Is the bowl chipped?"))
         Assert.NotEmpty(Site.Mails("buyer@example.com", "Is the bowl chipped?"))
+        Assert.True(Hosted.Start().SendMail("buyer@example.com", "Glass bowl", "Is the bowl cracked?"))
     End Sub
 
     <Fact>

@@ -30,7 +30,7 @@ Public Class SendMail
         Dim smtppassword As String = Convert.ToString(DotNetNuke.Entities.Host.Host.GetHostSettingsDictionary()("SMTPPassword"))
         Dim smtpservername As String = Convert.ToString(DotNetNuke.Entities.Host.Host.GetHostSettingsDictionary()("SMTPServer"))
 
-        DotNetNuke.Services.Mail.Mail.SendMail(EmailFrom, Email, "", BCC, DotNetNuke.Services.Mail.MailPriority.Normal, Subject, CType(MailHTML, DotNetNuke.Services.Mail.MailFormat), System.Text.Encoding.UTF8, Body, "", smtpservername, smtpAuthentication, smtusername, smtppassword)
+        bSent = DotNetNuke.Services.Mail.Mail.SendMail(EmailFrom, Email, "", BCC, DotNetNuke.Services.Mail.MailPriority.Normal, Subject, CType(MailHTML, DotNetNuke.Services.Mail.MailFormat), System.Text.Encoding.UTF8, Body, "", smtpservername, smtpAuthentication, smtusername, smtppassword) = ""
         Return bSent
     End Function
 
@@ -52,7 +52,7 @@ Public Class SendMail
         Dim smtppassword As String = Convert.ToString(DotNetNuke.Entities.Host.Host.GetHostSettingsDictionary()("SMTPPassword"))
         Dim smtpservername As String = Convert.ToString(DotNetNuke.Entities.Host.Host.GetHostSettingsDictionary()("SMTPServer"))
 
-        DotNetNuke.Services.Mail.Mail.SendMail(FromEmail, Email, "", BCC, DotNetNuke.Services.Mail.MailPriority.Normal, Subject, CType(MailHTML, DotNetNuke.Services.Mail.MailFormat), System.Text.Encoding.UTF8, Body, "", smtpservername, smtpAuthentication, smtusername, smtppassword)
+        bSent = DotNetNuke.Services.Mail.Mail.SendMail(FromEmail, Email, "", BCC, DotNetNuke.Services.Mail.MailPriority.Normal, Subject, CType(MailHTML, DotNetNuke.Services.Mail.MailFormat), System.Text.Encoding.UTF8, Body, "", smtpservername, smtpAuthentication, smtusername, smtppassword) = ""
         Return bSent
     End Function
 
