@@ -63,6 +63,14 @@ Public Class ItemPageTests
         Stranger.Open(ItemPage(ID))
         Stranger.Click("cmdPlaceaBid")
         Assert.DoesNotContain("PBMaxBid", Stranger.Page)
+        ' A bid confirmed after the listing has ended is refused.
+        Buyer.Open(ItemPage(ID))
+        Buyer.Click("cmdPlaceaBid")
+        Buyer.SetField("PBMaxBid", "30")
+        Buyer.Click("Submit1")
+        Site.Rows("update AAPItems set EndBid=@p0 where ItemID=@p1", Now.AddMinutes(-1).ToString("yyyy-MM-dd HH:mm:ss"), ID)
+        Buyer.Click("Submit2")
+        Assert.Contains("bidding for the item is closed", Buyer.Text)
     End Sub
 
     <Fact>

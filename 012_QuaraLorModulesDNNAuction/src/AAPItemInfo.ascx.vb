@@ -290,7 +290,8 @@ Partial Public Class AAPItemInfo
             Dim Sql As String = "select StartPrice,MaximumBid,IncrementBid,ReservePrice,Quantity,TotalBids,FirstBid,CurrentBid,EndBid,SellType,ItemName,AAPItems.UserID from AAPItems where ItemID=" & ItemID & " and EndBid>='" & New ConnectDB().ymd(Now) & "'"
             Dim DR, DR1, DR2 As SqlDataReader
             DR = New ConnectDB().SQLDataReader1(Sql)
-            DR.Read()
+            ' No row once the listing has ended: the message above tells the bidder, and no one is mailed.
+            If Not DR.Read() Then DR.Close() : ShowConfirm(False) : Exit Sub
             Dim MyHTML As HTMLEmail = New HTMLEmail
             Dim SiteURL As String = MyHTML.GetSiteURL("DesktopModules/DNNAuction/")
             Dim ItemName As String = DR("ItemName")
@@ -418,6 +419,7 @@ Partial Public Class AAPItemInfo
             Dim DR As SqlDataReader = New ProcessAuction().getuser(UserId)
             DR.Read()
             lblFrom.Text = DR("UserName")
+            DR.Close()
         Else
             Message.Text = GetString("Please Sign-In to send a message", LocalResourceFile)
         End If
@@ -436,9 +438,11 @@ Partial Public Class AAPItemInfo
                 result = New SendMail().SendMailFromTo(DR1("Email"), DR("Email"), Subject, lblmessage.Text, False, "")
                 If chkSendCopyToEmail.Checked Then temp = New SendMail().SendMail(DR1("Email"), Subject, lblmessage.Text, False, "")
                 Message.Text = GetString("Your question was sent to the Seller", LocalResourceFile)
+                DR1.Close()
             Else
                 Message.Text = GetString("Seller Informmation not found", LocalResourceFile)
             End If
+            DR.Close()
             pnlContent.Visible = True
             pnlAskSeller.Visible = False
 
@@ -496,6 +500,8 @@ Partial Public Class AAPItemInfo
     End Sub
 
     Protected Sub cmdDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
+        ' Only administrators delete bids, as only they are shown the button.
+        If Not (UserInfo.IsSuperUser Or UserInfo.IsInRole("Administrators")) Then Exit Sub
         Dim I As Integer
         For I = 0 To DGBidHistory.Items.Count - 1
             Dim chk As CheckBox = CType(DGBidHistory.Items(I).FindControl("chkID"), CheckBox)
