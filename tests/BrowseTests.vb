@@ -44,6 +44,12 @@ Public Class BrowseTests
         Assert.Matches(">Main</a> &gt<a [^>]*>Bikes" & Site.Run & "<", Buyer.Page)
         Assert.Contains("Items found: 1 Item Title Price Bids Time Left", Buyer.Text)
         Assert.Contains("Blue tourer", Buyer.Text)
+        ' A category picked from the menu stays picked when the sort changes.
+        Buyer.PostBackLink("Racing bikes")
+        Buyer.SetField("lstSort", "1")
+        Buyer.PostBack("lstSort")
+        Assert.Contains(">Racing bikes<", Buyer.Page)
+        Assert.DoesNotContain("Blue tourer", Buyer.Text)
     End Sub
 
     <Fact>

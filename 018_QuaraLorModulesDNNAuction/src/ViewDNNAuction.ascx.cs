@@ -304,8 +304,8 @@ namespace QuaraLor.Modules.DNNAuction
                 this.Response.Redirect(Strings.Replace(EditUrl(), "/Edit", "/AAPItemInfo/ItemID/" + ItemID + "/BidNow/Yes", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), true);
             }
             // A VB string compare treats a missing parameter (null) as "", so an absent CategoryID
-            // skips this block.
-            if (Operators.CompareString(this.Request.Params["CategoryID"], "", false) != 0)
+            // skips this block. Postbacks keep the category the page shows.
+            if (!IsPostBack && Operators.CompareString(this.Request.Params["CategoryID"], "", false) != 0)
             {
                 CategoryID.Text = this.Request.Params["CategoryID"];
                 AuctionType.Text = this.Request.Params["AuctionType"];
