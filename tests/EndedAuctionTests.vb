@@ -90,6 +90,7 @@ Public Class EndedAuctionTests
         Assert.True(Seller.Text.IndexOf("Idle ironing board") < Seller.Text.IndexOf("Another armchair"))
         Seller.PostBackLink("Item")
         Assert.True(Seller.Text.IndexOf("Another armchair") < Seller.Text.IndexOf("Bidden bench"))
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(Seller.Page, "&nbsp;&nbsp;My Feedback").Count)
         Assert.True(Seller.Text.IndexOf("Bidden bench") < Seller.Text.IndexOf("Idle ironing board"))
         Seller.CheckRow("Bidden bench", "chkID")
         Seller.CheckRow("Idle ironing board", "chkID")

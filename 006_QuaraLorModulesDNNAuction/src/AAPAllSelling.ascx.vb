@@ -58,7 +58,8 @@ Partial Public Class AAPAllSelling
             itemId = Int32.Parse(Request.Params("ItemID"))
         End If
         If UserId > 0 Then
-
+            ' The items a postback restores from view state are built anew.
+            Menu.Items(0).ChildItems.Clear()
             AddMenu(Localization.GetString("My Feedback", CommonLocalResourceFile), EditUrl("AAPFeedback"))
 
             If (UserInfo.IsInRole("Auction Seller Only") And Not UserInfo.IsSuperUser) Then
