@@ -154,6 +154,7 @@ Public Class EndedAuctionTests
         Buyer.Open("/tabid/1/ctl/AAPFeedback/mid/1/Default.aspx")
         Buyer.Click("LeaveFeedback")
         Assert.Contains(ID & " Feedback fiddle: selleronly", Buyer.Text)
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(Buyer.Page, "&nbsp;&nbsp;My Feedback").Count)
         Dim Row As String = Text.RegularExpressions.Regex.Match(Buyer.Page, "<tr\b(?:(?!</tr>).)*Feedback fiddle: selleronly.*?</tr>", Text.RegularExpressions.RegexOptions.Singleline).Value
         Buyer.Raise(Text.RegularExpressions.Regex.Match(Row, "__doPostBack\(&#39;([^&]*)&#39;").Groups(1).Value, "")
         Buyer.SetField("Comments", "Quick and friendly")
@@ -166,6 +167,10 @@ Public Class EndedAuctionTests
         Assert.Contains("Positives: " & (Positives + 1), Visitor.Text)
         Assert.Contains("Quick and friendly", Visitor.Text)
         Assert.Matches("Positive " & (Positives + 1) & " " & (Positives + 1) & " " & (Positives + 1), Visitor.Text)
+        ' An older rating comes first once the Date column is sorted.
+        Site.Rows("insert into AAPRatings (ItemID,RatedUserID,UserID,Score,Comments,Posted) values (@p0,5,1,1,'Early praise','2025-01-01 00:00:00')", ID)
+        Visitor.PostBackLink("Date")
+        Assert.InRange(Visitor.Text.IndexOf("Early praise"), 0, Visitor.Text.IndexOf("Quick and friendly"))
     End Sub
 
 End Class

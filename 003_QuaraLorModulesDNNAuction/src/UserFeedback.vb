@@ -24,8 +24,10 @@ Public Class UserFeedback
         GetUserFeedback = UserReader("select AAPUsers.*,Username from AAPUsers,{ObjectQualifier}Users where AAPUsers.UserID={ObjectQualifier}Users.UserID and AAPUsers.UserID=@UserID", UserID)
     End Function
 
-    Public Function GetUserFeedbacks(ByVal UserID As Integer) As SqlDataReader
-        GetUserFeedbacks = UserReader("select RatingID,AAPRatings.ItemID,Score,Comments,Posted,Username from AAPRatings,{ObjectQualifier}Users where AAPRatings.UserID={ObjectQualifier}Users.UserID and RatedUserID=@UserID and Posted is not null order by Posted desc", UserID)
+    ' Newest first unless a grid column's sort expression ("Posted", "Score desc"...) is given.
+    Public Function GetUserFeedbacks(ByVal UserID As Integer, Optional ByVal SortBy As String = "") As SqlDataReader
+        If SortBy = "" Then SortBy = "Posted desc"
+        GetUserFeedbacks = UserReader("select RatingID,AAPRatings.ItemID,Score,Comments,Posted,Username from AAPRatings,{ObjectQualifier}Users where AAPRatings.UserID={ObjectQualifier}Users.UserID and RatedUserID=@UserID and Posted is not null order by " & System.Text.RegularExpressions.Regex.Replace(SortBy, "[^\w\s,\.]", ""), UserID)
     End Function
 
     Public Function GetRateOthers(ByVal UserID As Integer) As SqlDataReader

@@ -42,12 +42,12 @@
   <asp:Button ID="LeaveFeedback" runat="server" Text="Leave feedback" />
   <asp:DataGrid ID="DGRatings" runat="server" AutoGenerateColumns="false" DataKeyField="RatingID" AllowSorting="true" OnSortCommand="Sort_Grid">
     <Columns>
-      <asp:TemplateColumn HeaderText="Item"><ItemTemplate><%# Eval("ItemID") %></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn HeaderText="From"><ItemTemplate><%# Eval("Username") %></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Item" SortExpression="ItemID"><ItemTemplate><%# Eval("ItemID") %></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="From" SortExpression="Username"><ItemTemplate><%# Eval("Username") %></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn Visible="false" />
       <asp:TemplateColumn HeaderText="Rating"><ItemTemplate><%# GetRating(Convert.ToInt32(Eval("Score"))) %></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn HeaderText="Comment"><ItemTemplate><%# Eval("Comments") %></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn HeaderText="Date"><ItemTemplate><%# Eval("Posted") %></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Date" SortExpression="Posted"><ItemTemplate><%# Eval("Posted") %></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </asp:DataGrid>
 </asp:Panel>

@@ -141,7 +141,8 @@ Partial Public Class AAPFeedBack
     Sub Page_Load(ByVal Src As Object, ByVal E As EventArgs) Handles MyBase.Load
         ' Load the Menu
         Dim MenuClass As New MenuClass
-        MenuClass.ShowMenu(Menu, EditUrl())
+        ' The menu's items are kept in view state across postbacks.
+        If Not Page.IsPostBack Then MenuClass.ShowMenu(Menu, EditUrl())
 
         If Not Request.Params("ItemID") Is Nothing Then ItemId = CInt(Request.Params("ItemID"))
         LoginUserID = Me.UserId
@@ -208,13 +209,14 @@ Partial Public Class AAPFeedBack
             TPast6Months.Text = (Val(Past6MonthsNeutral.Text) + Val(Past6MonthsNegative.Text) + Val(Past6MonthsPositive.Text)).ToString
 
             Dim RatingsReader As System.Data.SqlClient.SqlDataReader
-            RatingsReader = New UserFeedback().GetUserFeedbacks(cUserID.ToString)
+            RatingsReader = New UserFeedback().GetUserFeedbacks(cUserID.ToString, Sort)
 
             ' With no received ratings, DGRatings is left unbound.
             If RatingsReader.HasRows Then
                 DGRatings.DataSource = RatingsReader
                 DGRatings.DataBind()
             End If
+            RatingsReader.Close()
         End If
         ' Closes the summary reader whether or not a row was read.
         Reader.Close()
@@ -297,6 +299,7 @@ Partial Public Class AAPFeedBack
             pnlPostFeedback.Visible = False
             Message.Text = DotNetNuke.Services.Localization.Localization.GetString("No Feeback to Leave", LocalResourceFile)
         End If
+        Reader.Close()
 
     End Sub
     ''' <summary>
