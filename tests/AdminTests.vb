@@ -42,6 +42,11 @@ Public Class AdminTests
         Host.Click("btnUpdate")
         Assert.Contains("Cheque 17 0.00 4.50 8.00", Host.Text)
         Assert.Equal(-4.5, CDbl(Site.Value("select Balance from AAPUsers where UserID=4")), 6)
+        Host.Click("btnAdd")
+        Host.SetField("txtAmount", "ten")
+        Host.Click("btnUpdate")
+        Assert.Contains("Error:", Host.Text)
+        Assert.Equal(3, CInt(Site.Value("select count(*) from AAPLedgers where UserID=4")))
     End Sub
 
     <Fact>

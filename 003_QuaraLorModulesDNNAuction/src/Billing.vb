@@ -21,11 +21,12 @@ Public Class Billing
         oReader = Conn.SQLDataReader1(SQL)
         Return oReader
     End Function
-    Public Function getledger(ByVal UserID As String) As DataSet
+    Public Function getledger(ByVal UserID As String, Optional ByVal SortBy As String = "") As DataSet
         Dim oReader As DataSet
         Dim SQL As String
         UserID = CStr(Val(UserID))
         SQL = "Select * from AAPLedgers where UserID=" & UserID
+        If SortBy <> "" Then SQL = SQL & " order by " & Regex.Replace(SortBy, "[^\w\s,\.]", "")
         Dim Conn As New ConnectDB
         oReader = Conn.SQLdataset(SQL)
         Return oReader

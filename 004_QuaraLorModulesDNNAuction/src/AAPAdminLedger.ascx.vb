@@ -46,7 +46,7 @@ Public Class AAPAdminLedger
 
         Dim auctions As DataSet
         Dim AuctionController As New Billing
-        auctions = AuctionController.getledger(auctionid)
+        auctions = AuctionController.getledger(auctionid, SortO)
         DGLedger.DataSource = auctions
         DGLedger.DataBind()
     End Sub
@@ -95,15 +95,20 @@ Public Class AAPAdminLedger
         pnlEntry.Visible = True
         pnlList.Visible = False
         txtAmount.Text = "0.00"
-        txtDate.Text = Now.ToString("MM/dd/yyyy")
+        ' In the site's own date format, which CDate reads back on Update.
+        txtDate.Text = Now.ToShortDateString()
         txtReference.Text = ""
     End Sub
     Protected Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
-        Dim userid As String = Request.QueryString("UserID")
-        Dim AuctionController As New ProcessAuction
-        AuctionController.addledger(userid, CStr(0), txtReference.Text, 0, CDbl(txtAmount.Text), CDate(txtDate.Text))
-        pnlList.Visible = True
-        pnlEntry.Visible = False
-        PopulateList()
+        Try
+            Dim userid As String = Request.QueryString("UserID")
+            Dim AuctionController As New ProcessAuction
+            AuctionController.addledger(userid, CStr(0), txtReference.Text, 0, CDbl(txtAmount.Text), CDate(txtDate.Text))
+            pnlList.Visible = True
+            pnlEntry.Visible = False
+            PopulateList()
+        Catch exc As Exception    ' An amount or a date that cannot be read
+            DotNetNuke.Services.Exceptions.Exceptions.ProcessModuleLoadException(Me, exc)
+        End Try
     End Sub
 End Class

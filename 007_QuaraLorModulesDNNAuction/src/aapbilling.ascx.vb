@@ -38,9 +38,12 @@ Partial Public Class AAPBilling
         Dim dr As SqlClient.SqlDataReader
         dr = New Billing().getusers(SortO)
         ' A data reader can be read only once, so binding must finish before it is closed.
-        DGWatching.DataSource = dr
-        DGWatching.DataBind()
-        dr.Close()
+        Try
+            DGWatching.DataSource = dr
+            DGWatching.DataBind()
+        Finally
+            dr.Close()
+        End Try
     End Sub
     Public Sub Sort_Grid(sender As Object, e As DataGridSortCommandEventArgs)
         Dim sortexpression As String
