@@ -235,7 +235,7 @@ namespace QuaraLor.Modules.DNNAuction
     {
         get
         {
-            ModuleActionCollection functionReturnValue = new ModuleActionCollection();
+            ModuleActionCollection Actions = new ModuleActionCollection();
 
             // Only signed-in users (UserId > 0) get any actions. Buyer-only is tested first, so a
             // user in both restricted roles gets the buyer set. Superusers always fall through to
@@ -244,34 +244,34 @@ namespace QuaraLor.Modules.DNNAuction
             {
                 if (UserInfo.IsInRole("Auction Buyer Only") && UserInfo.IsSuperUser == false)
                 {
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("My Feedback", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPFeedback"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("My Feedback", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPFeedback"), false, SecurityAccessLevel.View, true, false);
                     // Every "Default.aspx" in the edit URL (start 1, count -1) becomes
                     // "p/N/Default.aspx". N is the tab index the target page opens on: 0 Watching,
                     // 1 Bidding, 2 Won, 3 Didn't Win.
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Items I Didn't Win", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/3/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Items Won", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/2/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Bidding", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/1/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Watching", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/0/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Ledger", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPLedger"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Items I Didn't Win", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/3/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Items Won", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/2/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Bidding", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/1/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Watching", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllBuying"), "Default.aspx", "p/0/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Ledger", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPLedger"), false, SecurityAccessLevel.View, true, false);
                 }
                 else if (UserInfo.IsInRole("Auction Seller Only") && UserInfo.IsSuperUser == false)
                 {
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("My Feedback", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPFeedback"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("My Feedback", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPFeedback"), false, SecurityAccessLevel.View, true, false);
                     // The same path trick for the selling page: 0 Selling, 1 Sold, 2 Unsold.
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Unsold", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllSelling"), "Default.aspx", "p/2/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Sold", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllSelling"), "Default.aspx", "p/1/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Selling", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllSelling"), "Default.aspx", "p/0/Default.aspx", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Sell an Item", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPItemAddEdit"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Unsold", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllSelling"), "Default.aspx", "p/2/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Sold", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllSelling"), "Default.aspx", "p/1/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Selling", CommonLocalResourceFile), "AddContent.Action", "", "", Strings.Replace(EditUrl("AAPAllSelling"), "Default.aspx", "p/0/Default.aspx"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Sell an Item", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPItemAddEdit"), false, SecurityAccessLevel.View, true, false);
                 }
                 else
                 {
                     // In the full set, My Feedback alone uses ControlPanel access rather than
                     // View.
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("My Feedback", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPFeedback"), false, SecurityAccessLevel.ControlPanel, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("All Selling", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPAllSelling"), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("All Buying", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPAllBuying"), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Sell an Item", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPItemAddEdit"), false, SecurityAccessLevel.View, true, false);
-                    functionReturnValue.Add(GetNextActionID(), Localization.GetString("Ledger", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPLedger"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("My Feedback", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPFeedback"), false, SecurityAccessLevel.ControlPanel, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("All Selling", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPAllSelling"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("All Buying", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPAllBuying"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Sell an Item", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPItemAddEdit"), false, SecurityAccessLevel.View, true, false);
+                    Actions.Add(GetNextActionID(), Localization.GetString("Ledger", CommonLocalResourceFile), "AddContent.Action", "", "", EditUrl("AAPLedger"), false, SecurityAccessLevel.View, true, false);
                 }
                     
             }
@@ -283,7 +283,7 @@ namespace QuaraLor.Modules.DNNAuction
             string LicensedTo;
                 LicenseKey = Conversions.ToString(Settings["LicenseKey"]);
                 LicensedTo = Conversions.ToString(Settings["LicensedTo"]);
-            return functionReturnValue;
+            return Actions;
         }
         }
 
@@ -301,7 +301,7 @@ namespace QuaraLor.Modules.DNNAuction
             string ItemID = "";
             if (ItemID != "")
             {
-                this.Response.Redirect(Strings.Replace(EditUrl(), "/Edit", "/AAPItemInfo/ItemID/" + ItemID + "/BidNow/Yes", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary), true);
+                this.Response.Redirect(Strings.Replace(EditUrl(), "/Edit", "/AAPItemInfo/ItemID/" + ItemID + "/BidNow/Yes"), true);
             }
             // A VB string compare treats a missing parameter (null) as "", so an absent CategoryID
             // skips this block. Postbacks keep the category the page shows.
@@ -337,7 +337,7 @@ namespace QuaraLor.Modules.DNNAuction
 
             if (CatID != 0)
             {
-                var obj = new ItemsDB();
+                var Items = new ItemsDB();
                 string OrderBy = "";
 
                 // A sort value outside 0–6 leaves OrderBy empty.
@@ -372,7 +372,7 @@ namespace QuaraLor.Modules.DNNAuction
                 DLGallery.Visible = false;
 
                 // AuctionType and the search text act as filters alongside the category.
-                DataSet dsItems =  obj.GetItems(CatID, OrderBy, AuctionType.Text, false, txtSearch.Text);
+                DataSet dsItems =  Items.GetItems(CatID, OrderBy, AuctionType.Text, false, txtSearch.Text);
                 TotalItems.Text = "0";
 
                 if (lstView.SelectedValue == "0")
@@ -424,19 +424,19 @@ namespace QuaraLor.Modules.DNNAuction
             if (dt.DefaultView.Count > 0)
             {
                 int i = 0;
-                foreach (object r in dt.Rows)
+                foreach (DataRow r in dt.Rows)
                 {
                     MenuItem n = new MenuItem();
-                    n.Value = Conversions.ToString(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(r, new object[] { "CategoryID" }, null)));
+                    n.Value = Conversions.ToString(r["CategoryID"]);
                     // The name is trimmed, and a count is appended only when it is above zero.
-                    n.Text = "&nbsp;&nbsp;" + Strings.Trim(Conversions.ToString(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(r, new object[] { "CategoryName" }, null)))) + ShowItemCount(Conversions.ToInteger(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(r, new object[]{ "ItemCount" }, null))));
+                    n.Text = "&nbsp;&nbsp;" + Strings.Trim(Conversions.ToString(r["CategoryName"])) + ShowItemCount(Conversions.ToInteger(r["ItemCount"]));
                     MenuCategory.Items.Add(n);
-                    DataTable dt2 = new AAPCategoriesDB().GetCategoriesWithItems(Conversions.ToString(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(r, new object[] { "CategoryID" }, null))));
-                    foreach (object r2 in dt2.Rows)
+                    DataTable dt2 = new AAPCategoriesDB().GetCategoriesWithItems(Conversions.ToString(r["CategoryID"]));
+                    foreach (DataRow r2 in dt2.Rows)
                     {
                         MenuItem n2 = new MenuItem();
-                        n2.Value = Conversions.ToString(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(r2, new object[] { "CategoryID" }, null)));
-                        n2.Text = Conversions.ToString(Operators.AddObject(Operators.AddObject("&nbsp;&nbsp;", NewLateBinding.LateIndexGet(r2, new object[] { "CategoryName" }, null)), ShowItemCount(Conversions.ToInteger(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(r2, new object[] { "ItemCount" }, null))))));
+                        n2.Value = Conversions.ToString(r2["CategoryID"]);
+                        n2.Text = "&nbsp;&nbsp;" + r2["CategoryName"] + ShowItemCount(Conversions.ToInteger(r2["ItemCount"]));
                         // i must match the top item added for this row, so it is advanced exactly
                         // once per row.
                         MenuCategory.Items[i].ChildItems.Add(n2);
@@ -454,7 +454,7 @@ namespace QuaraLor.Modules.DNNAuction
             // Column 1 carries the featured flag as the text "True". For those rows every cell
             // except cell 0 gets the grid's footer back color. The bound uses Controls.Count,
             // which for a DataGridItem is its cell count.
-            if (Operators.CompareString(e.Item.Cells[1].Text, "True", false) == 0)
+            if (e.Item.Cells[1].Text == "True")
             {
                 int i;
                 int loopTo = checked(e.Item.Controls.Count - 1);
@@ -466,15 +466,15 @@ namespace QuaraLor.Modules.DNNAuction
             // cell 2 is "True" and Split gives at least two elements. "a;b" gives UBound 1 and
             // uses "a". A lone "a" gives UBound 0 and clears the cell. "a;" also counts as two
             // elements. Every other case blanks the cell, so the raw list is never rendered.
-            if ((Operators.CompareString(Strings.Trim(e.Item.Cells[3].Text), "", false) != 0
+            if ((Strings.Trim(e.Item.Cells[3].Text) != ""
                         && !Information.IsDBNull(e.Item.Cells[3].Text)))
             {
-                Array AllPix = Strings.Split(e.Item.Cells[3].Text, ";");
+                string[] AllPix = Strings.Split(e.Item.Cells[3].Text, ";");
                 string ID = e.Item.Cells[0].Text;
-                if (Operators.CompareString(e.Item.Cells[2].Text, "True", false) == 0
+                if (e.Item.Cells[2].Text == "True"
                     && Information.UBound(AllPix, 1) > 0)
                 {
-                    string FirstPic = Conversions.ToString(RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(AllPix, new object[] { 0 }, null)));
+                    string FirstPic = AllPix[0];
                     // Bound cell text arrives HTML-encoded, so the ID and picture name are decoded
                     // before being joined into the path. The whole URL is attribute-encoded again
                     // below. Example: site + "/AuctionPictures/12/a" + "Thumb.JPG".
@@ -493,18 +493,14 @@ namespace QuaraLor.Modules.DNNAuction
         }
         public string GetSubCat(string CategoryID)
         {
-            string functionReturnValue = null;
             AAPCategoriesDB objCS = new AAPCategoriesDB();
             // Conversions.ToString(false) passes the text "False". The list is ','-separated, with
             // 10 as the last argument.
-            functionReturnValue = objCS.GetCategoryChildren(CategoryID, "desktopdefault.aspx?TabID=" + this.Request.Params["TabId"], Conversions.ToString(false), ",", 10);
-            return functionReturnValue;
+            return objCS.GetCategoryChildren(CategoryID, "desktopdefault.aspx?TabID=" + this.Request.Params["TabId"], Conversions.ToString(false), ",", 10);
         }
         public string GetCatURL(string CategoryID)
         {
-            string functionReturnValue = new AAPCategoriesDB().NavigateCategoryURL(CategoryID);
-
-            return functionReturnValue;
+            return new AAPCategoriesDB().NavigateCategoryURL(CategoryID);
         }
         /// <summary>
         /// Returns the text after the first Find1, cut before the next Find2 when Find2 is given.
@@ -513,25 +509,20 @@ namespace QuaraLor.Modules.DNNAuction
         /// </summary>
         public string between(string Str1, string Find1, string Find2)
         {
-            string functionReturnValue = null;
-
-            int Find1Pos = Strings.InStr(Str1, Find1, Microsoft.VisualBasic.CompareMethod.Binary);
+            int Find1Pos = Strings.InStr(Str1, Find1);
             string result = "";
             if (Find1Pos > 0)
             {
                 result = Strings.Mid(Str1, checked(Find1Pos + Strings.Len(Find1)));
                 if (Operators.CompareString(Find2, "", false) != 0)
                 {
-                    Find1Pos = Strings.InStr(result, Find2, Microsoft.VisualBasic.CompareMethod.Binary);
+                    Find1Pos = Strings.InStr(result, Find2);
                     if (Find1Pos > 0)
                         result = Strings.Mid(result, 1, checked(Find1Pos - 1));
 
                 }
             }
-            functionReturnValue = result;
-
-
-            return functionReturnValue;
+            return result;
         }
         /// <summary>
         /// Example: 5 gives "(5)". Zero or a negative count gives "", so categories without items
@@ -539,25 +530,16 @@ namespace QuaraLor.Modules.DNNAuction
         /// </summary>
         public string ShowItemCount(int Ctr)
         {
-            string functionReturnValue = null;
-
             string result = "";
             if (Ctr > 0)
                 result = "(" + Strings.Trim(Conversions.ToString(Ctr)) + ")";
-            functionReturnValue = result;
-
-            return functionReturnValue;
+            return result;
         }
         public string ItemInfoURL(int ItemID)
         {
-            string functionReturnValue = null;
-
             // The replace hits every "Edit" in the URL, not only the control key segment.
-            string result = new MenuClass().RemovePopup(Strings.Replace(EditUrl("ItemID", Conversions.ToString(ItemID)), "Edit", "AAPItemInfo", 1, -1, Microsoft.VisualBasic.CompareMethod.Binary));
-
-
-            functionReturnValue = result;
-            return functionReturnValue;
+            string result = new MenuClass().RemovePopup(Strings.Replace(EditUrl("ItemID", Conversions.ToString(ItemID)), "Edit", "AAPItemInfo"));
+            return result;
 
         }
         
