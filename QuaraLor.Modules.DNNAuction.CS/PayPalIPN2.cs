@@ -54,7 +54,7 @@ namespace QuaraLor.Modules.DNNAuction
 				string Txn_id;
 				rc = new RoleController();
 				pc = new PortalController();
-				string strEmail = "cmd=_notify-validate";
+				string strPostData = "cmd=_notify-validate";
 				foreach (string strKey in Request.Form)
 				{
 					string strValue = Request.Form[strKey];
@@ -114,7 +114,7 @@ namespace QuaraLor.Modules.DNNAuction
 							break;
 					}
 
-					strEmail = strEmail + string.Format("&{0}={1}", strKey, DotNetNuke.Common.Globals.HTTPPOSTEncode(strValue));
+					strPostData = strPostData + string.Format("&{0}={1}", strKey, DotNetNuke.Common.Globals.HTTPPOSTEncode(strValue));
 				}
 				if (ValidTxn)
 				{
@@ -122,10 +122,10 @@ namespace QuaraLor.Modules.DNNAuction
 					string strRequest = System.Configuration.ConfigurationManager.AppSettings["PayPalIPNUrl"] ?? "https://www.paypal.com/cgi-bin/webscr";
 					objRequestIPN = (HttpWebRequest)WebRequest.Create(strRequest);
 					objRequestIPN.Method = "POST";
-					objRequestIPN.ContentLength = strEmail.Length;
+					objRequestIPN.ContentLength = strPostData.Length;
 					objRequestIPN.ContentType = "application/x-www-form-urlencoded";
 					var myWriter = new StreamWriter(objRequestIPN.GetRequestStream());
-					myWriter.Write(strEmail);
+					myWriter.Write(strPostData);
 					myWriter.Close();
 					var objResponse = (HttpWebResponse)objRequestIPN.GetResponse();
 					var objReader = new StreamReader(objResponse.GetResponseStream());
@@ -145,8 +145,8 @@ namespace QuaraLor.Modules.DNNAuction
 				{
 					if (AmountPaid != 0)
 					{
-						var objReport = new ProcessAuction();
-						objReport.addledger(System.Convert.ToString(UserID), System.Convert.ToString(0), Item_Number.ToString(), 0, System.Convert.ToDouble(AmountPaid.ToString()), System.Convert.ToDateTime(new ConnectDB().ymd(DateTime.Now)));
+						var objProcessAuction = new ProcessAuction();
+						objProcessAuction.addledger(System.Convert.ToString(UserID), "0", Item_Number, 0, AmountPaid, System.Convert.ToDateTime(new ConnectDB().ymd(DateTime.Now)));
 					}
 					else
 					{
