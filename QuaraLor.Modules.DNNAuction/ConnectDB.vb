@@ -73,7 +73,7 @@ Public Class ConnectDB
         If DateTimeFormat = "" Then
             DateTimeFormat = "yyyy/MM/dd hh:mm:ss tt"
         End If
-        ymd = CStr(DateToConvert.ToString(DateTimeFormat))
+        ymd = DateToConvert.ToString(DateTimeFormat)
     End Function
 
     Public Sub SQLExecute(ByVal SQL As String)

@@ -59,9 +59,6 @@ End Function
 
 Public Function GetItemDetails(ByVal ItemID As String) As ItemDetails
 
-Dim connect As New ConnectDB
-Dim cnt As SqlClient.SqlConnection = connect.ConnectDB
-
 If ItemID = "" Then ItemID = "0"
 
 Dim txt As String
@@ -348,8 +345,8 @@ If FileX.PostedFile.FileName.Length > 0 Then
             s = 0
             x = VSize
             y = HSize
-            w = 200
-            h = 200
+            w = HSize
+            h = VSize
 
             'Checks the width to look for a fall, and it is assumed it is proprotional
 
@@ -433,8 +430,7 @@ If CInt(Days) > 0 Then
     endbid = DateAdd(DateInterval.Hour, (CInt(Days) * 24), startbid)
 ElseIf IsDate(ClosingDate) Then
     endbid = Convert.ToDateTime(ClosingDate)
-    Dim x As Long = DateDiff(DateInterval.Day, startbid, endbid)
-    Days = CInt(x.ToString)
+    Days = DateDiff(DateInterval.Day, startbid, endbid)
 End If
 
     txt = "INSERT INTO AAPItems ( " & _
@@ -629,8 +625,8 @@ If itm.BuyItNow <> 0 Then
 
             RedirectTourl = Replace(EditUrl("ItemID", ItemID), "Edit", "AAPItemInfo")
 
-            Dim psQ As New ProcessAuction
-            Call psQ.endbidding(ItemID, RedirectTourl)
+            Dim oProcessAuction As New ProcessAuction
+            Call oProcessAuction.endbidding(ItemID, RedirectTourl)
 
         End If
 
@@ -686,8 +682,8 @@ Public Function submitbid(ByVal ItemID As Integer, ByVal UserID As String, ByVal
                     Dim RedirectTourl As String
                     RedirectTourl = Replace(EditUrl("ItemID", ItemID), "Edit", "AAPItemInfo")
 
-                    Dim psQ As New ProcessAuction
-                    Call psQ.endbidding(ItemID, RedirectTourl)
+                    Dim oProcessAuction As New ProcessAuction
+                    Call oProcessAuction.endbidding(ItemID, RedirectTourl)
 
                     Dim txt1 As String = "update AAPItems set EndBid='" & Now & "' where ItemID=" & ItemID
                     Call New ConnectDB().SQLExecute(txt1)
@@ -701,8 +697,6 @@ Public Function submitbid(ByVal ItemID As Integer, ByVal UserID As String, ByVal
 
                 End If
 
-                Dim userid1 As Integer = dru("UserID")
-
                 txt = "select * from AAPitembids where ProxyBid=" & Bid & " and ItemID=" & ItemID & " and UserID=" & UserID
 
                 Dim drbid As SqlDataReader = New ConnectDB().SQLDataReader1(txt)
@@ -710,9 +704,6 @@ Public Function submitbid(ByVal ItemID As Integer, ByVal UserID As String, ByVal
                 If Not drbid.Read Then
 
                     Dim selltype As String = cdbnull(dr("SellType"))
-                    Dim itemname As String = dr("ItemName")
-                    Dim EndBid As Date = dr("EndBid")
-                    Dim CurrentBid1 As Double = dr("CurrentBid")
 
                     If selltype = "Reverse Auction" Then
                         balanceqty = markbidwinners(ItemID, UserID, balanceqty, Bid, Quantity, False, "Reverse Auction", "")
@@ -742,27 +733,19 @@ Public Function submitbid(ByVal ItemID As Integer, ByVal UserID As String, ByVal
     dr.Close()
 
 
-    If submitbid <> "" Then
-
-        submitbid = submitbid
-
-    Else
+    If submitbid = "" Then
 
         txt = "select * from AAPitembids where BidWinner=1 and ItemID=" & ItemID & " and UserID=" & userID
 
         dr = New ConnectDB().SQLDataReader1(txt)
 
-        Dim submitbid1 As String = ""
-
         If dr.Read Then
-            submitbid1 = "Highest Bid"
+            submitbid = "Highest Bid"
         Else
-            submitbid1 = "Outbidded"
+            submitbid = "Outbidded"
         End If
 
         dr.Close()
-
-        submitbid = submitbid1
 
     End If
 
@@ -807,9 +790,7 @@ Dim dr, jbiddr As SqlDataReader
 
     Else
 
-        Dim oBid As Double = Bid
-
-        postbid(ItemID, UserID, Bid, oBid, Quantity, WatchThisItem, SellType)
+        postbid(ItemID, UserID, Bid, Bid, Quantity, WatchThisItem, SellType)
 
         txt = "update AAPitembids set BidWinner=0 where ItemID=" & ItemID
         Call New ConnectDB().SQLExecute(txt)
