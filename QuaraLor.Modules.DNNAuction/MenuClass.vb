@@ -16,9 +16,7 @@ Public Class MenuClass
 
     Public Sub MenuRedirect(ByVal LinkURL As String)
         If LinkURL.Length = 0 Then LinkURL = DotNetNuke.Common.Globals.NavigateURL()
-        Dim l As HttpContext
-        l = HttpContext.Current
-        l.Response.Redirect(LinkURL)
+        HttpContext.Current.Response.Redirect(LinkURL)
     End Sub
 
     Public Sub AddMenu(ByVal MenuS As Menu, ByVal TextString As String, ByVal LinkURL As String)
@@ -39,7 +37,6 @@ Public Class MenuClass
         Dim SharedResources As String = h.GetSharedResources()
 
         Dim userID As Integer
-        Dim xMenuClass As New MenuClass
         userID = DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.UserID
         Dim IsAdmin As Boolean
         IsAdmin = DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.IsSuperUser
@@ -47,25 +44,25 @@ Public Class MenuClass
         If userID > 0 Then
             If DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.IsInRole("Auction Buyer Only") And Not IsAdmin = True Then
                 '"BUYER MENU"
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items I Didn't Win", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/3/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items Won", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/2/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Bidding", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/1/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Watching", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/0/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Ledger", SharedResources), EditURL.Replace("/Edit/", "/AAPLedger/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items I Didn't Win", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/3/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Items Won", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/2/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Bidding", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/1/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Watching", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllBuying/"), "Default.aspx", "p/0/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Ledger", SharedResources), EditURL.Replace("/Edit/", "/AAPLedger/"))
             ElseIf DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo.IsInRole("Auction Seller Only") And Not IsAdmin = True Then
                 '"SELLER MENU"
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Unsold", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/2/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sold", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/1/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Selling", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/0/Default.aspx"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sell an Item", SharedResources), EditURL.Replace("/Edit/", "/AAPItemAddEdit/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Unsold", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/2/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sold", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/1/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Selling", SharedResources), Replace(EditURL.Replace("/Edit/", "/AAPAllSelling/"), "Default.aspx", "p/0/Default.aspx"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sell an Item", SharedResources), EditURL.Replace("/Edit/", "/AAPItemAddEdit/"))
             Else
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("All Selling", SharedResources), EditURL.Replace("/Edit/", "/AAPAllSelling/"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("All Buying", SharedResources), EditURL.Replace("/Edit/", "/AAPAllBuying/"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sell an Item", SharedResources), EditURL.Replace("/Edit/", "/AAPItemAddEdit/"))
-                xMenuClass.AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Ledger", SharedResources), EditURL.Replace("/Edit/", "/AAPLedger/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("My Feedback", SharedResources), EditURL.Replace("/Edit/", "/AAPFeedback/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("All Selling", SharedResources), EditURL.Replace("/Edit/", "/AAPAllSelling/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("All Buying", SharedResources), EditURL.Replace("/Edit/", "/AAPAllBuying/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Sell an Item", SharedResources), EditURL.Replace("/Edit/", "/AAPItemAddEdit/"))
+                AddMenu(Menu, DotNetNuke.Services.Localization.Localization.GetString("Ledger", SharedResources), EditURL.Replace("/Edit/", "/AAPLedger/"))
             End If
         Else
             Menu.Visible = False
